@@ -1,0 +1,23 @@
+Namespace Filters.DSP.Subtractive
+    Public Class HiPass
+        Inherits StreamPlayer.Filters.DSP.DSPFilter
+        Dim Buffer As New StreamPlayer.Data.CircularBuffer(3)
+        ''' <summary>
+        ''' Subtracts the sample at delay 2 from the current one, so DC cancels.
+        ''' </summary>
+        Public Overrides Sub Process()
+            Dim S As Short
+            Dim [IS] As Short = Inputs
+
+            Buffer.Write([IS])
+            Buffer.Read()
+
+            S += Buffer.ReadDelay(2)
+            ' Limiting to -32767 before negating avoids the -32768 case, which has no positive
+            ' Short.
+            S = -Math.Max(S, CShort(-32767))
+
+            Outputs = FMath.Add([IS], S)
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,45 @@
+Namespace Filters.DSP.Subtractive
+    Public Class LowPass
+        Inherits StreamPlayer.Filters.DSP.DSPFilter
+        ''' <summary>
+        ''' The buffer holds 75000 / 150 = 500 samples, so Samples must stay below that.
+        ''' </summary>
+        Dim Buffer As New StreamPlayer.Data.CircularBuffer(75000 / 150)
+        Public Sub New()
+            Samples = 15
+
+        End Sub
+        Dim IntSamples As Integer
+        Dim FracSamples As Single
+        Dim InvSampleSum As Single
+        Dim SampleSum As Single
+        Public Property Samples() As Single
+            Get
+                Return SampleSum
+            End Get
+            Set(ByVal Value As Single)
+                SampleSum = Value
+                InvSampleSum = 1 / SampleSum
+                IntSamples = Math.Floor(Value)
+                FracSamples = SampleSum - IntSamples
+            End Set
+        End Property
+        Public Overrides Sub Process()
+            Dim S As Integer
+            Dim [IS] As Short = Inputs
+
+            Buffer.Write([IS])
+            Buffer.Read()
+            For C As Integer = 1 To IntSamples
+                S += Buffer.ReadDelay(C)
+            Next
+            If FracSamples > 0 Then
+                S += Buffer.ReadDelay(IntSamples + 1) * FracSamples
+            End If
+            ' S is an Integer, so the scaled average is rounded back to a whole number.
+            S *= InvSampleSum
+            Outputs = S
+
+        End Sub
+    End Class
+End Namespace
