@@ -73,7 +73,7 @@ Public Class RPForm
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
-        TestingFilter.State = RealSoundMode.Recording
+        TestingFilter.State = RealSoundMode.RecordMix
 
     End Sub
 
@@ -258,7 +258,7 @@ Public Class RPForm
         ' TestingFilter.
         If Not IsNothing(TestingFilter) Then
             If CheckBox1.Checked Then
-                TestingFilter.State = RealSoundMode.Recording
+                TestingFilter.State = RealSoundMode.RecordMix
             Else
                 TestingFilter.State = RealSoundMode.None
             End If

@@ -27,7 +27,7 @@ Public Class TrackMan
     ''' </summary>
     Private Sub CloseForm()
         If InvokeRequired Then
-            Dim CloseForm As New Action(AddressOf CloseForm)
+            Dim CloseForm As New Action(AddressOf Me.CloseForm)
             Invoke(CloseForm)
         Else
             ForceClosing = True

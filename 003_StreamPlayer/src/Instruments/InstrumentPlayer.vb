@@ -35,7 +35,7 @@ Namespace Instruments
         Private Function GetTotalPlayPosDelay() As Single
             Dim Sum As Single
 
-            For Each Val In PlayPosDtDelay
+            For Each Val As Single In PlayPosDtDelay
                 Sum += Val
             Next
 

@@ -82,10 +82,10 @@ Namespace Sound
                 Filters.ProcessFilter(Instrument, Buffer, DataLen)
                 Filters.ProcessFilters(Buffer, DataLen)
                 If Not IsNothing(Instrument.Distortion) Then
-                    Instrument.Distortion.c(Buffer, DataLen)
+                    Instrument.Distortion.Filter(Buffer, DataLen)
                 End If
-                Equalizer.c(Buffer, DataLen)
-                VolumeFilter.c(Buffer, DataLen)
+                Equalizer.Filter(Buffer, DataLen)
+                VolumeFilter.Filter(Buffer, DataLen)
                 CType(Sound, Streaming.StereoSoundPlayer).Feed(DataLen)
                 If InstrumentPlayer.Playing AndAlso
                     Not IsNothing(InstrumentPlayer.ActualRenderable) Then

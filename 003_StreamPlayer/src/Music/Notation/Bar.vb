@@ -1,12 +1,9 @@
 Imports System.Xml
 
 Namespace Music.Notation
-''' <summary>
-''' Beats is not created here. It must be assigned before AddBeat, Load or PlayingDuration is used.
-''' </summary>
 Public Class Bar
   Public Time As TimeSignature
-  Public Beats As List(Of Beat)
+  Public Beats As New List(Of Beat)
   Public Position As Double
 
   Public ReadOnly Property Duration() As Double

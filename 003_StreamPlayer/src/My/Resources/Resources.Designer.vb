@@ -158,6 +158,15 @@ Namespace My.Resources
         '<summary>
         '  Looks up a localized resource of type System.IO.UnmanagedMemoryStream.
         '</summary>
+        Friend ReadOnly Property Noise2() As System.IO.UnmanagedMemoryStream
+            Get
+                Return ResourceManager.GetStream("Noise2", resourceCulture)
+            End Get
+        End Property
+        
+        '<summary>
+        '  Looks up a localized resource of type System.IO.UnmanagedMemoryStream.
+        '</summary>
         Friend ReadOnly Property OpenHiHat() As System.IO.UnmanagedMemoryStream
             Get
                 Return ResourceManager.GetStream("OpenHiHat", resourceCulture)

@@ -5,7 +5,7 @@ Public Class FastLowPass
     Private _samples As Integer
 
     Private bAlpha, biAlpha As Byte
-    Private LastInput As Integer
+    Private LastInput As Short
 
     Public Property Samples() As Single
         Get
