@@ -37,6 +37,7 @@ Partial Class HelpDialog
         Me.TextBox1.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.TextBox1.Size = New System.Drawing.Size(484, 361)
         Me.TextBox1.TabIndex = 0
+        Me.TextBox1.TabStop = False
         '
         'HelpDialog
         '

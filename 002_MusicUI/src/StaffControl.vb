@@ -75,7 +75,7 @@ Public Class StaffControl
     ''' the beat over the same height, and Note.DrawProps.Bounds the note head. Returns the X where
     ''' the last bar ends.
     ''' </summary>
-    Private Function Layout() As Integer
+    Private Function LayOutBars() As Integer
         Dim X As Integer = LeftMargin
         Dim Top As Integer = GetStepY(6)
         For Each Bar As Bar In _Staff.Bars
@@ -97,7 +97,7 @@ Public Class StaffControl
         Dim G As Graphics = Drawer.Graphics
         G.Clear(BackColor)
         If IsNothing(_Staff) Then Return
-        Layout()
+        LayOutBars()
 
         For Each Beat As Beat In _Staff.Beats
             If Beat.DrawProps.IsPlaying Then
@@ -193,7 +193,7 @@ Public Class StaffControl
                     Return
                 End If
             Next
-            If e.X >= Layout() Then
+            If e.X >= LayOutBars() Then
                 _Staff.AddBar(New Bar)
                 _Staff.TrackDuration = 0
                 UpdateDrawing()

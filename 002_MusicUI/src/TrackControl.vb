@@ -57,7 +57,7 @@ Public Class TrackControl
     ''' Puts each row into StaffTrack.DrawProps.Bounds and each block into Staff.DrawProps.Bounds,
     ''' which the mouse handlers then hit.
     ''' </summary>
-    Private Sub Layout()
+    Private Sub LayOutStaffs()
         If IsNothing(_Tracks) Then Return
         Dim Row As Integer = 0
         For Each Track As VoiceTrack In _Tracks.Tracks
@@ -77,7 +77,7 @@ Public Class TrackControl
         Dim G As Graphics = Drawer.Graphics
         G.Clear(BackColor)
         If IsNothing(_Tracks) Then Return
-        Layout()
+        LayOutStaffs()
 
         Using LinePen As New Pen(Color.FromArgb(45, 45, 45))
             ' A faint line every 4 beats.

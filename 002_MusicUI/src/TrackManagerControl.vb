@@ -9,7 +9,7 @@ Imports StreamPlayer.Sound
 Public Class TrackManagerControl
     Inherits UserControl
 
-    Private WithEvents _Player As SongPlayer
+    Public WithEvents Player As SongPlayer
     Public Tracks As New Song
     ''' <summary>
     ''' Set by the PickingInstrument handler; Nothing adds no track.
@@ -33,21 +33,12 @@ Public Class TrackManagerControl
         Buttons.Renderer = New ToolStripProfessionalRenderer(New DarkProffesionalColors)
         Buttons.Items.Add("Add", Nothing, AddressOf AddTrack)
         Buttons.Items.Add("Remove", Nothing, AddressOf RemoveTrack)
-        Buttons.Items.Add("Play", Nothing, Sub() Tracks.PlayAction())
-        Buttons.Items.Add("Pause", Nothing, Sub() Tracks.PauseAction())
-        Buttons.Items.Add("Stop", Nothing, Sub() Tracks.StopAction())
+        Buttons.Items.Add("Play", Nothing, Sub() SongAction(Sub() Tracks.PlayAction()))
+        Buttons.Items.Add("Pause", Nothing, Sub() SongAction(Sub() Tracks.PauseAction()))
+        Buttons.Items.Add("Stop", Nothing, Sub() SongAction(Sub() Tracks.StopAction()))
         Controls.Add(List)
         Controls.Add(Buttons)
     End Sub
-
-    Public Property Player() As SongPlayer
-        Get
-            Return _Player
-        End Get
-        Set(ByVal value As SongPlayer)
-            _Player = value
-        End Set
-    End Property
 
     ''' <summary>
     ''' Only the first call makes the player; it then plays the song's tracks.
@@ -78,13 +69,15 @@ Public Class TrackManagerControl
     End Sub
 
     ''' <summary>
-    ''' Lists each track by its instrument.
+    ''' Lists each track by its instrument, keeping the selection where it can.
     ''' </summary>
     Public Sub UpdateAll()
+        Dim Selected As Integer = List.SelectedIndex
         List.Items.Clear()
         For Each Track As VoiceTrack In Tracks.Tracks
             List.Items.Add(Track.Instrument.Name)
         Next
+        If Selected < List.Items.Count Then List.SelectedIndex = Selected
     End Sub
 
     ''' <summary>
@@ -93,11 +86,13 @@ Public Class TrackManagerControl
     Public Sub ChangeInstrument(ByVal Instrument As Instrument)
         If List.SelectedIndex < 0 Then Return
         Dim Track As VoiceTrack = Tracks.Tracks(List.SelectedIndex)
-        Track.KillNotes()
-        Track.Instrument = Instrument
-        For Each Player As InstrumentTrackPlayer In GetTrackPlayers()
-            If Player.InstrumentPlayer Is Track Then Player.Instrument = Instrument
-        Next
+        SongAction(Sub()
+                       Track.KillNotes()
+                       Track.Instrument = Instrument
+                       For Each Player As InstrumentTrackPlayer In GetTrackPlayers()
+                           If Player.InstrumentPlayer Is Track Then Player.Instrument = Instrument
+                       Next
+                   End Sub)
         UpdateAll()
     End Sub
 
@@ -116,11 +111,20 @@ Public Class TrackManagerControl
 
     Private Sub RemoveTrack(ByVal sender As Object, ByVal e As EventArgs)
         If List.SelectedIndex < 0 Then Return
-        Tracks.Tracks(List.SelectedIndex).KillNotes()
+        SongAction(AddressOf Tracks.Tracks(List.SelectedIndex).KillNotes)
         Tracks.Tracks.RemoveAt(List.SelectedIndex)
         SyncPlayerTracks()
         UpdateAll()
         RaiseEvent TrackListEdited()
+    End Sub
+
+    ''' <summary>
+    ''' Runs Action holding the player's track list, which the play loop holds for each pass.
+    ''' </summary>
+    Private Sub SongAction(ByVal Action As Action)
+        SyncLock GetTrackPlayers()
+            Action()
+        End SyncLock
     End Sub
 
     Private Function GetTrackPlayers() As List(Of TrackPlayer)
@@ -145,11 +149,11 @@ Public Class TrackManagerControl
         End SyncLock
     End Sub
 
-    Private Sub Player_CasualTick() Handles _Player.CasualTick
+    Private Sub Player_CasualTick() Handles Player.CasualTick
         If IsHandleCreated Then BeginInvoke(New MethodInvoker(Sub() RaiseEvent CallUpdateDrawing()))
     End Sub
 
-    Private Sub Player_LoopStopped() Handles _Player.LoopStopped
+    Private Sub Player_LoopStopped() Handles Player.LoopStopped
         RaiseEvent PlayerClosed()
     End Sub
 End Class

@@ -54,7 +54,8 @@ Namespace Sound
         ''' <summary>
         ''' Sleeping tracks get RestUpdate and the others PreUpdate then Update, dt being the
         ''' seconds since the last pass. A track that is not updated, or no longer in Tracks, has
-        ''' its sound stopped.
+        ''' its sound stopped. Each pass holds Tracks, so that whoever changes the song while the
+        ''' loop runs can take that lock to be seen whole.
         ''' </summary>
         Private Sub PlayLoop(ByVal Token As Object)
             Dim Clock As Stopwatch = Stopwatch.StartNew()
@@ -64,26 +65,28 @@ Namespace Sound
                 Dim Now As Double = Clock.Elapsed.TotalSeconds
                 Dim dt As Double = Now - Last
                 Last = Now
-                Dim Current() As TrackPlayer = GetTracks()
-                StopSounds(Updated.Except(Current))
-                Updated = Current
-                For Each Track As TrackPlayer In Current
-                    SyncLock Track
-                        Try
-                            If Not ControlPlaying Then
-                                Track.Sound.Stop()
-                            ElseIf Track.IsSlepping Then
-                                Track.RestUpdate(dt)
-                                Track.Sound.Stop()
-                            Else
-                                Track.PreUpdate(dt)
-                                Track.Update(dt)
-                            End If
-                        Catch Ex As InvalidOperationException
-                            ' The song was edited during this pass; the next pass takes the edit.
-                        End Try
-                    End SyncLock
-                Next
+                SyncLock Tracks
+                    Dim Current() As TrackPlayer = Tracks.ToArray()
+                    StopSounds(Updated.Except(Current))
+                    Updated = Current
+                    For Each Track As TrackPlayer In Current
+                        SyncLock Track
+                            Try
+                                If Not ControlPlaying Then
+                                    Track.Sound.Stop()
+                                ElseIf Track.IsSlepping Then
+                                    Track.RestUpdate(dt)
+                                    Track.Sound.Stop()
+                                Else
+                                    Track.PreUpdate(dt)
+                                    Track.Update(dt)
+                                End If
+                            Catch Ex As InvalidOperationException
+                                ' The song was edited during this pass; the next pass takes the edit.
+                            End Try
+                        End SyncLock
+                    Next
+                End SyncLock
                 If Now - LastTick >= 0.04 Then
                     LastTick = Now
                     RaiseEvent CasualTick()
