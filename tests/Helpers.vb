@@ -40,6 +40,34 @@ Public Module Helpers
     End Function
 
     ''' <summary>
+    ''' A 16-bit 44100 Hz WAV file of Samples (interleaved when stereo), with an odd-sized LIST
+    ''' chunk before the data when OddChunk.
+    ''' </summary>
+    Public Function WavBytes(ByVal Channels As Short, ByVal Samples() As Short, Optional ByVal OddChunk As Boolean = False) As Byte()
+        Dim Wav As New IO.MemoryStream
+        Dim Writer As New IO.BinaryWriter(Wav)
+        Writer.Write(Text.Encoding.ASCII.GetBytes("RIFF----WAVEfmt "))
+        Writer.Write(16)
+        Writer.Write(1S)
+        Writer.Write(Channels)
+        Writer.Write(44100)
+        Writer.Write(88200 * Channels)
+        Writer.Write(CShort(2 * Channels))
+        Writer.Write(16S)
+        If OddChunk Then
+            Writer.Write(Text.Encoding.ASCII.GetBytes("LIST"))
+            Writer.Write(3)
+            Writer.Write(New Byte() {0, 0, 0, 0})
+        End If
+        Writer.Write(Text.Encoding.ASCII.GetBytes("data"))
+        Writer.Write(Samples.Length * 2)
+        For Each Sample As Short In Samples
+            Writer.Write(Sample)
+        Next
+        Return Wav.ToArray()
+    End Function
+
+    ''' <summary>
     ''' The frames written to a 16-bit stereo WAV file so far (none before it is made).
     ''' </summary>
     Public Function FramesIn(ByVal Path As String) As Integer

@@ -61,21 +61,8 @@ Public Class RuleTests
 
     <Fact>
     Public Sub WavReadersStopAtTheirEnd()
-        Dim Wav As New IO.MemoryStream
-        Dim Writer As New IO.BinaryWriter(Wav)
-        Writer.Write(Text.Encoding.ASCII.GetBytes("RIFF----WAVEfmt "))
-        Writer.Write(16)
-        Writer.Write(New Short() {1, 2}.SelectMany(AddressOf BitConverter.GetBytes).ToArray())
-        Writer.Write(New Integer() {44100, 176400}.SelectMany(AddressOf BitConverter.GetBytes).ToArray())
-        Writer.Write(New Short() {4, 16}.SelectMany(AddressOf BitConverter.GetBytes).ToArray())
-        ' A chunk of odd size is padded to an even length.
-        Writer.Write(Text.Encoding.ASCII.GetBytes("LIST"))
-        Writer.Write(3)
-        Writer.Write(New Byte() {0, 0, 0, 0})
-        Writer.Write(Text.Encoding.ASCII.GetBytes("data"))
-        Writer.Write(8)
-        Writer.Write(New Short() {1, 2, 3, 4}.SelectMany(AddressOf BitConverter.GetBytes).ToArray())
-        Wav.Position = 0
+        ' A chunk of odd size before the data is padded to an even length.
+        Dim Wav As New IO.MemoryStream(WavBytes(2, {1, 2, 3, 4}, True))
         Dim Reader As WaveFileBufferRead = New WavFileReader(Wav).GetReader()
         Dim L, R As Short
         Assert.Equal(2, Reader.Size)

@@ -1,5 +1,6 @@
 Imports System.Windows.Forms
 Imports SoundGen
+Imports StreamPlayer.Recording
 Imports Xunit
 
 Public Class SoundGenTests
@@ -71,6 +72,67 @@ Public Class SoundGenTests
         Dim Notes() As Double = ReadLeft(Output, Played + 17640, 17640)
         Assert.True(Tone(Notes, 220) > 4 * Tone(Notes, 300))
 
+        Window.Close()
+        Assert.True(WaitFor(Function() Window.IsDisposed))
+    End Sub
+
+    <Fact>
+    Public Sub RecAndPlayLoopsTheCaptureInputWithItsMetronome()
+        Dim Capture As String = IO.Path.GetTempFileName()
+        Dim Tone330() As Short = Enumerable.Range(0, 3 * 44100).Select(Function(I) CShort(8000 * Math.Sin(2 * Math.PI * 330 * I / 44100))).ToArray()
+        IO.File.WriteAllBytes(Capture, WavBytes(1, Tone330))
+        Environment.SetEnvironmentVariable("DIRECTSOUND_CAPTURE", Capture)
+        Dim Output As String = NewOutput()
+        Dim Form As New RPForm
+        Form.Show()
+        Raise(Form, "OnActivated", EventArgs.Empty)
+        WaitFor(Function() False, 1.5)
+        Dim Recorder As RealSound = GetType(RPForm).GetField("TestingFilter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Form)
+        ' The first second of the loop holds the captured tone, and the metronome clicks.
+        Dim Recorded() As Double = Recorder.Data.Items.Take(44100).Select(Function(V) CDbl(V)).ToArray()
+        Assert.True(Tone(Recorded, 330) > 4 * Tone(Recorded, 250))
+        Assert.True(ReadLeft(Output, 0, 44100).Max() > 8000)
+        Dim Before() As Short = Recorder.Data.Items.Skip(22050).Take(4410).ToArray()
+        AllIn(Form).OfType(Of Button)().Single(Function(B) B.Text = "Attenuate").PerformClick()
+        Assert.Equal(Before.Select(Function(V) CShort(V * 0.5F)), Recorder.Data.Items.Skip(22050).Take(4410))
+        AllIn(Form).OfType(Of Button)().Single(Function(B) B.Text = "Close").PerformClick()
+        Assert.True(WaitFor(Function() Form.IsDisposed))
+    End Sub
+
+    <Fact>
+    Public Sub TheMenuAddsATrackSetsTheQualityAndShowsAboutAndHelp()
+        Dim Window As New TrackMan
+        Window.Show()
+        Raise(Window, "OnActivated", EventArgs.Empty)
+        Dim Manager As MusicUI.TrackManagerControl = AllIn(Window).OfType(Of MusicUI.TrackManagerControl)().Single()
+        ' A group picks its first instrument.
+        WhenDialog(Sub(Dialog)
+                       Dim Tree As TreeView = AllIn(Dialog).OfType(Of TreeView)().Single()
+                       Tree.SelectedNode = Tree.Nodes(0)
+                       AllIn(Dialog).OfType(Of Button)().Single(Function(B) B.Text = "OK").PerformClick()
+                   End Sub)
+        ClickItem(Manager, "Add")
+        Assert.Equal("Piano", Manager.Tracks.Tracks.Single().Instrument.Name)
+        Dim Track As StreamPlayer.Sound.InstrumentTrackPlayer = Manager.Player.Tracks.Single()
+        Dim OldSound As StreamPlayer.Sound.Streaming.StreamSound = Track.Sound
+        Track.UseEffects = False
+        ClickItem(Window, "Quality High")
+        Assert.True(WaitFor(Function() Track.Sound IsNot OldSound AndAlso Track.UseEffects))
+        Dim Ticks As Integer
+        AddHandler Manager.CallUpdateDrawing, Sub() Ticks += 1
+        Assert.True(WaitFor(Function() Ticks > 0))
+
+        Dim About As String = Nothing
+        WhenDialog(Sub(Dialog)
+                       About = AllIn(Dialog).OfType(Of Label)().Single().Text
+                       Dialog.Close()
+                   End Sub)
+        ClickItem(Window, "About")
+        Assert.Equal("ELDENIA Songwriter 0.9", About)
+        ClickItem(Window, "Help")
+        Dim Help As HelpDialog = OpenForm(Of HelpDialog)()
+        Assert.StartsWith("ELDENIA Songwriter - starting guide", AllIn(Help).OfType(Of TextBox)().Single().Text)
+        Help.Close()
         Window.Close()
         Assert.True(WaitFor(Function() Window.IsDisposed))
     End Sub

@@ -42,8 +42,12 @@ Public Class TrackManagerTests
         Dim Piano() As Double = ReadLeft(Path, Played + 13230, 22050)
         Assert.True(Tone(Piano, 220) > 4 * Tone(Piano, 300))
 
+        ClickItem(Manager, "Pause")
+        Assert.False(Track.Playing)
+        Assert.True(Track.PlayingPosition > 1)
         ' Stopped first, so that no note starts with the new instrument before Play.
         ClickItem(Manager, "Stop")
+        Assert.Equal(0.0, Track.PlayingPosition)
         AllIn(Manager).OfType(Of ListBox)().Single().SelectedIndex = 0
         Manager.ChangeInstrument(InstrumentFactory.GetInstrument("Clarinet"))
         Dim Changed As Integer = FramesIn(Path)
@@ -56,7 +60,7 @@ Public Class TrackManagerTests
     End Sub
 
     <Fact>
-    Public Sub NewSongsAndClosingFollowThePlayer()
+    Public Sub RemovingNewSongsAndClosingFollowThePlayer()
         Dim Manager As New Manager
         Dim Closed As Integer
         Dim DrawnOn As New List(Of Integer)
@@ -64,8 +68,14 @@ Public Class TrackManagerTests
         AddHandler Manager.CallUpdateDrawing, Sub() DrawnOn.Add(Threading.Thread.CurrentThread.ManagedThreadId)
         Manager.Picked = InstrumentFactory.GetInstrument("Piano")
         ClickItem(Manager, "Add")
+        Manager.Picked = InstrumentFactory.GetInstrument("Bass")
+        ClickItem(Manager, "Add")
+        AllIn(Manager).OfType(Of ListBox)().Single().SelectedIndex = 0
+        ClickItem(Manager, "Remove")
+        Assert.Equal(3, Manager.Edits)
         Dim Song As Song = Manager.Tracks
-        Assert.Single(Manager.Player.Tracks)
+        Assert.Same(Manager.Picked, Song.Tracks.Single().Instrument)
+        Assert.Same(Song.Tracks(0), CType(Manager.Player.Tracks.Single(), InstrumentTrackPlayer).InstrumentPlayer)
         Manager.NewSong()
         Assert.Same(Song, Manager.Tracks)
         Assert.Empty(Song.Tracks)

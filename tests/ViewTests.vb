@@ -2,6 +2,7 @@ Imports System.Drawing
 Imports System.Windows.Forms
 Imports StreamPlayer.Instruments
 Imports StreamPlayer.Music.Notation
+Imports StreamPlayer.Sound
 Imports Xunit
 
 Public Class ViewTests
@@ -130,5 +131,26 @@ Public Class ViewTests
 
         Assert.Equal(2, Staff.Bars.Count)
         Assert.Equal(8.0, Staff.TrackDuration)
+    End Sub
+
+    <Fact>
+    Public Sub EditingWhileThePhrasePlaysKeepsThePlayerRunning()
+        Dim Track As VoiceTrack = MakeTrack("Piano", 1, 3)
+        Dim Staff As Staff = Track.Tracks(0).Staffs(0)
+        Dim Player As New SongPlayer(IntPtr.Zero)
+        Player.Tracks.Add(New InstrumentTrackPlayer(Player, Track, Track.Instrument))
+        Track.Play()
+        Player.ControlPlaying = True
+        Dim View As New StaffView(Staff)
+        For I As Integer = 1 To 300
+            View.Press(MouseButtons.Left, Integer.MaxValue, StepY(Staff.Bars(0), 2))
+            View.Press(MouseButtons.Left, Staff.Bars(0).DrawProps.Bounds.X + 2, StepY(Staff.Bars(0), I Mod 8))
+            Threading.Thread.Sleep(1)
+        Next
+        Dim Ticked As New Threading.ManualResetEvent(False)
+        AddHandler Player.CasualTick, Sub() Ticked.Set()
+        Assert.True(Ticked.WaitOne(1000))
+        Player.ForcedStop()
+        Assert.Equal(301, Staff.Bars.Count)
     End Sub
 End Class

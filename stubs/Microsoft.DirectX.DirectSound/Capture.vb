@@ -80,7 +80,8 @@ Namespace Microsoft.DirectX.DirectSound
                     Next
                     SourceFrame += 1
                     For Each Position As BufferPositionNotify In Notifications
-                        If Position.Offset >= At AndAlso Position.Offset < At + Block Then Signal(Position.EventNotifyHandle)
+                        ' Once an event is gone, nobody waits for this buffer any more.
+                        If Position.Offset >= At AndAlso Position.Offset < At + Block AndAlso Not Signal(Position.EventNotifyHandle) Then Return
                     Next
                     Written += Block
                 End While
@@ -93,11 +94,18 @@ Namespace Microsoft.DirectX.DirectSound
             Return 0
         End Function
 
-        Private Shared Sub Signal(ByVal Handle As IntPtr)
+        ''' <summary>
+        ''' Sets the event of that handle; False when the handle is closed.
+        ''' </summary>
+        Private Shared Function Signal(ByVal Handle As IntPtr) As Boolean
             Dim Signaled As New EventWaitHandle(False, EventResetMode.AutoReset)
             Signaled.SafeWaitHandle = New SafeWaitHandle(Handle, False)
-            Signaled.Set()
-        End Sub
+            Try
+                Return Signaled.Set()
+            Catch Ex As IOException
+                Return False
+            End Try
+        End Function
 
         ''' <summary>
         ''' Returns Count values of the given type read from the ring at Offset, wrapping at its end.
