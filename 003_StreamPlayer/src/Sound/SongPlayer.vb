@@ -24,6 +24,9 @@ Namespace Sound
             RestartForcedStop()
         End Sub
 
+        ''' <summary>
+        ''' Starts the loop (again) on a new thread.
+        ''' </summary>
         Public Sub RestartForcedStop()
             Running = New Object
             Dim LoopThread As New Threading.Thread(AddressOf PlayLoop)
@@ -31,10 +34,16 @@ Namespace Sound
             LoopThread.Start(Running)
         End Sub
 
+        ''' <summary>
+        ''' Returns at once; the loop ends after its current pass and raises LoopStopped.
+        ''' </summary>
         Public Sub ForcedStop()
             Running = Nothing
         End Sub
 
+        ''' <summary>
+        ''' Ends the loop as ForcedStop does, when the player is closing.
+        ''' </summary>
         Public Sub StopPlayLoop()
             ForcedStop()
         End Sub
