@@ -142,6 +142,7 @@ Public Class ViewTests
         Track.Play()
         Player.ControlPlaying = True
         Dim View As New StaffView(Staff)
+        View.SongLock = Player.Tracks
         For I As Integer = 1 To 300
             View.Press(MouseButtons.Left, Integer.MaxValue, StepY(Staff.Bars(0), 2))
             View.Press(MouseButtons.Left, Staff.Bars(0).DrawProps.Bounds.X + 2, StepY(Staff.Bars(0), I Mod 8))

@@ -7,6 +7,8 @@ Public Class TrackMan
 
     Private Sub TrackMan_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         TrackManagerControl1.InitPlayer()
+        TrackControl1.SongLock = TrackManagerControl1.Player.Tracks
+        StaffControl1.SongLock = TrackManagerControl1.Player.Tracks
     End Sub
 
     ''' <summary>

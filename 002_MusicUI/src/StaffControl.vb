@@ -18,6 +18,10 @@ Public Class StaffControl
 
     Private WithEvents Drawer As Drawing.GraphicDrawer
     Private _Staff As Staff
+    ''' <summary>
+    ''' Held while the staff is edited; the program hands in the lock that its play loop holds.
+    ''' </summary>
+    Public SongLock As New Object
 
     Public Sub New()
         SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.Opaque, True)
@@ -171,7 +175,9 @@ Public Class StaffControl
             For Each Beat As Beat In _Staff.Beats
                 For Each Note As Note In Beat.Notes
                     If Note.DrawProps.Bounds.Contains(e.Location) Then
-                        Beat.Notes.Remove(Note)
+                        SyncLock SongLock
+                            Beat.Notes.Remove(Note)
+                        End SyncLock
                         UpdateDrawing()
                         Return
                     End If
@@ -183,19 +189,25 @@ Public Class StaffControl
                 If e.X >= Bar.DrawProps.Bounds.Left AndAlso e.X < Bar.DrawProps.Bounds.Right Then
                     For Each Beat As Beat In Bar.Beats
                         If e.X >= Beat.DrawProps.Bounds.Left AndAlso e.X < Beat.DrawProps.Bounds.Right Then
-                            Beat.AddNote(New Note(StaffStep))
+                            SyncLock SongLock
+                                Beat.AddNote(New Note(StaffStep))
+                            End SyncLock
                             UpdateDrawing()
                             Return
                         End If
                     Next
-                    Bar.AddNote(New Note(StaffStep), Bar.Time.NoteDuration)
+                    SyncLock SongLock
+                        Bar.AddNote(New Note(StaffStep), Bar.Time.NoteDuration)
+                    End SyncLock
                     UpdateDrawing()
                     Return
                 End If
             Next
             If e.X >= LayOutBars() Then
-                _Staff.AddBar(New Bar)
-                _Staff.TrackDuration = 0
+                SyncLock SongLock
+                    _Staff.AddBar(New Bar)
+                    _Staff.TrackDuration = 0
+                End SyncLock
                 UpdateDrawing()
             End If
         End If

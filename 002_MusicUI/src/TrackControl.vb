@@ -16,6 +16,10 @@ Public Class TrackControl
 
     Private WithEvents Drawer As Drawing.GraphicDrawer
     Private _Tracks As Song
+    ''' <summary>
+    ''' Held while a phrase is added; the program hands in the lock that its play loop holds.
+    ''' </summary>
+    Public SongLock As New Object
 
     Public Event ActualStaffChanged(ByVal Staff As Staff)
 
@@ -153,7 +157,9 @@ Public Class TrackControl
                     Staff.KeySignature = New KeySignature
                     Staff.Position = e.X \ BeatWidth
                     Staff.AddBar(New Bar)
-                    STrack.AddStaff(Staff)
+                    SyncLock SongLock
+                        STrack.AddStaff(Staff)
+                    End SyncLock
                     SelectStaff(Staff)
                     Return
                 End If

@@ -80,19 +80,15 @@ Namespace Sound
                     Updated = Current
                     For Each Track As TrackPlayer In Current
                         SyncLock Track
-                            Try
-                                If Not ControlPlaying Then
-                                    Track.Sound.Stop()
-                                ElseIf Track.IsSlepping Then
-                                    Track.RestUpdate(dt)
-                                    Track.Sound.Stop()
-                                Else
-                                    Track.PreUpdate(dt)
-                                    Track.Update(dt)
-                                End If
-                            Catch Ex As InvalidOperationException
-                                ' The song was edited during this pass; the next pass takes the edit.
-                            End Try
+                            If Not ControlPlaying Then
+                                Track.Sound.Stop()
+                            ElseIf Track.IsSlepping Then
+                                Track.RestUpdate(dt)
+                                Track.Sound.Stop()
+                            Else
+                                Track.PreUpdate(dt)
+                                Track.Update(dt)
+                            End If
                         End SyncLock
                     Next
                 End SyncLock
