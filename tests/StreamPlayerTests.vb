@@ -10,7 +10,8 @@ Imports Xunit
 Public Class StreamPlayerTests
     ''' <summary>
     ''' Step 1 is A 440 (the piano's carrier plays it at half, 220 Hz); step 3 is C 523, which the
-    ''' nylon guitar plays an octave down, 261.6 Hz.
+    ''' nylon guitar plays an octave down, 261.6 Hz. The second read is 0.2 s to 1.2 s, past the
+    ''' notes' onsets.
     ''' </summary>
     <Fact>
     Public Sub PlayingASongWritesItsNotesAtTheirPitches()
@@ -26,8 +27,8 @@ Public Class StreamPlayerTests
         Player.ControlPlaying = True
         Threading.Thread.Sleep(2000)
         Player.ForcedStop()
-        Dim Notes() As Double = ReadLeft(Path, 2205, 22050)
-        Assert.Equal(22050, Notes.Length)
+        Dim Notes() As Double = ReadLeft(Path, 8820, 44100)
+        Assert.Equal(44100, Notes.Length)
         Assert.True(Tone(Notes, 220) > 4 * Tone(Notes, 300))
         Assert.True(Tone(Notes, 261.6) > 4 * Tone(Notes, 300))
     End Sub
