@@ -214,8 +214,7 @@ Public Class StaffControl
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-        Drawer.Update(ClientRectangle)
-        Drawer.Draw()
+        UpdateDrawing()
     End Sub
 
     Protected Overrides Sub OnResize(ByVal e As EventArgs)

@@ -168,8 +168,7 @@ Public Class TrackControl
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-        Drawer.Update(ClientRectangle)
-        Drawer.Draw()
+        UpdateDrawing()
     End Sub
 
     Protected Overrides Sub OnResize(ByVal e As EventArgs)
