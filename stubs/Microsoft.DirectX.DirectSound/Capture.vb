@@ -8,6 +8,8 @@ Imports Microsoft.Win32.SafeHandles
 
 Namespace Microsoft.DirectX.DirectSound
     Public Class Capture
+        Public Sub Dispose()
+        End Sub
     End Class
 
     Public Class CaptureBuffer
@@ -17,6 +19,7 @@ Namespace Microsoft.DirectX.DirectSound
         Private SourceChannels As Integer = 1
         Private SourceFrame As Integer
         Private Filler As Thread
+        Private Running As Boolean
         Friend Notifications() As BufferPositionNotify = New BufferPositionNotify() {}
 
         Public Sub New(ByVal Description As CaptureBufferDescription, ByVal Device As Capture)
@@ -55,6 +58,7 @@ Namespace Microsoft.DirectX.DirectSound
         End Function
 
         Public Sub Start(ByVal Looping As Boolean)
+            Running = True
             Filler = New Thread(AddressOf Fill)
             Filler.IsBackground = True
             Filler.Start()
@@ -85,7 +89,15 @@ Namespace Microsoft.DirectX.DirectSound
                     Next
                     Written += Block
                 End While
-            Loop
+            Loop While Running
+        End Sub
+
+        Public Sub [Stop]()
+            Running = False
+        End Sub
+
+        Public Sub Dispose()
+            [Stop]()
         End Sub
 
         Private Function NextSample(ByVal Channel As Integer) As Short

@@ -13,6 +13,7 @@ Namespace Microsoft.DirectX.DirectSound
         Private Output As FileStream
         Private DataBytes As Integer
         Private Mixer As Thread
+        Private Disposed As Boolean
 
         Public Sub SetCooperativeLevel(ByVal Owner As IntPtr, ByVal Level As CooperativeLevel)
         End Sub
@@ -54,7 +55,15 @@ Namespace Microsoft.DirectX.DirectSound
                     Next
                 End SyncLock
                 WriteOutput(Mix)
-            Loop
+            Loop Until Disposed
+            If Not IsNothing(Output) Then Output.Close()
+        End Sub
+
+        ''' <summary>
+        ''' Ends the mixing; the mixer then closes the output file.
+        ''' </summary>
+        Public Sub Dispose()
+            Disposed = True
         End Sub
 
         Private Sub WriteOutput(ByVal Mix() As Integer)
@@ -137,6 +146,10 @@ Namespace Microsoft.DirectX.DirectSound
 
         Public Sub [Stop]()
             Device.StopMixing(Me)
+        End Sub
+
+        Public Sub Dispose()
+            [Stop]()
         End Sub
 
         ''' <summary>

@@ -8,8 +8,8 @@ Namespace Filters
         Sub Add(ByVal Filter As Filter)
             If Not IsNothing(Filter) Then
                 Filter.SamplesPerSecond = SamplesPerSecond
+                Filters.Add(Filter)
             End If
-            Filters.Add(Filter)
         End Sub
         ''' <summary>
         ''' Filters run in list order on the same buffer, so each sees the output of the one before

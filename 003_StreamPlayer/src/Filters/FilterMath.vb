@@ -127,7 +127,7 @@ Namespace Filters
             Return X * 255
         End Function
         Function ToLargeByte(ByVal X As Single) As Byte
-            Return (X * 0.1F / 255)
+            Return (X / 10.0F * 255)
         End Function
         Function ToLargeSingle(ByVal X As Byte) As Single
             Return (X * 10.0F / 255)

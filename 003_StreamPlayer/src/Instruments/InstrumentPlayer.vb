@@ -25,7 +25,7 @@ Namespace Instruments
         Public MustOverride ReadOnly Property CanKillVoiceNotes() As Boolean
 
         Public Function Update(ByVal Tempo As Double, ByVal dt As Single) As Double
-            InternUpdate(Tempo, dt)
+            Update = InternUpdate(Tempo, dt)
             UpdateRealPlayPos(dt)
         End Function
         Private Sub SetRealTimePlayPos()
@@ -137,6 +137,7 @@ Namespace Instruments
 
             ' Grows the stream by the shortfall before reading DataLen * 2 values. For example,
             ' DataLen 1024 with MaxReadLen 1500 grows it by 548.
+            If IsNothing(ActualRenderable.RenderStream) Then ActualRenderable.RenderStream = New Data.BufferStream(100)
             If ActualRenderable.RenderStream.MaxReadLen < DataLen * 2 Then
                 Dim LittLen As Integer = DataLen * 2 - ActualRenderable.RenderStream.MaxReadLen
                 ActualRenderable.RenderStream.Grow(LittLen)

@@ -11,6 +11,7 @@ Namespace Recording
         Private OutputBufferSize As Integer
         Private Const NUM_BUFFERS As Integer = 1
         Private CapBuffer As CaptureBuffer
+        Private CaptureDevice As Capture
         Private DevBuffer As SecondaryBuffer
         Private Device As Microsoft.DirectX.DirectSound.Device
         Private resetEvent As System.Threading.AutoResetEvent
@@ -46,13 +47,15 @@ Namespace Recording
             DevBuffer = CreateDeviceBuffer()
             SubscribeEvents()
             Offset = 0
+            ' Holds five capture buffers' worth of 16-bit samples. It is made before the thread
+            ' that writes to it starts.
+            Buffer = New Data.CircularBuffer(CInt(CapBuffer.Caps.BufferBytes / 2 * 5))
             CaptureThread = New System.Threading.Thread(AddressOf CaptureThreadWork)
             CaptureThread.Start()
-            ' Holds five capture buffers' worth of 16-bit samples.
-            Buffer = New Data.CircularBuffer(CInt(CapBuffer.Caps.BufferBytes / 2 * 5))
         End Sub
         Private Function CreateCaptureBuffer() As CaptureBuffer
-            Return New CaptureBuffer(New CaptureBufferDescription With {.BufferBytes = CaptureBufferSize, .Format = WaveFormat}, New Capture)
+            CaptureDevice = New Capture
+            Return New CaptureBuffer(New CaptureBufferDescription With {.BufferBytes = CaptureBufferSize, .Format = WaveFormat}, CaptureDevice)
         End Function
         Private Function CreateDeviceBuffer() As SecondaryBuffer
             ' Without a device there is no echo buffer, and Nothing is returned.
@@ -98,9 +101,18 @@ Namespace Recording
         End Sub
         Public Sub StopRecording()
             ' The loop sees Close only after its next wake-up, so the 1.5 × Delay sleep gives it
-            ' time to do so.
+            ' time to do so. Once it has ended, the buffers, the device and the event are released.
             Close = True
             System.Threading.Thread.Sleep(CInt(Delay * 1.5F))
+            CaptureThread.Join()
+            CapBuffer.Stop()
+            CapBuffer.Dispose()
+            CaptureDevice.Dispose()
+            If Not IsNothing(DevBuffer) Then
+                DevBuffer.Stop()
+                DevBuffer.Dispose()
+            End If
+            resetEvent.Close()
         End Sub
         Private Function IsReady() As Boolean
             Return Not Close

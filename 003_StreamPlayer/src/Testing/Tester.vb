@@ -185,16 +185,19 @@ Namespace Testing
             Try
                 RaiseEvent Out("Creating 32 bits bitmap")
                 ' All three bitmaps are 800 by 600 and differ only in pixel format.
-                Dim B1 As New Bitmap(800, 600, Imaging.PixelFormat.Format32bppPArgb)
-                TestGraphicsWithBitmap(B1)
+                Using B1 As New Bitmap(800, 600, Imaging.PixelFormat.Format32bppPArgb)
+                    TestGraphicsWithBitmap(B1)
+                End Using
 
                 RaiseEvent Out("Creating 24 bits bitmap")
-                Dim B2 As New Bitmap(800, 600, Imaging.PixelFormat.Format24bppRgb)
-                TestGraphicsWithBitmap(B2)
+                Using B2 As New Bitmap(800, 600, Imaging.PixelFormat.Format24bppRgb)
+                    TestGraphicsWithBitmap(B2)
+                End Using
 
                 RaiseEvent Out("Creating 16 bits bitmap")
-                Dim B3 As New Bitmap(800, 600, Imaging.PixelFormat.Format16bppRgb565)
-                TestGraphicsWithBitmap(B3)
+                Using B3 As New Bitmap(800, 600, Imaging.PixelFormat.Format16bppRgb565)
+                    TestGraphicsWithBitmap(B3)
+                End Using
 
             Catch EX As Exception
                 RaiseEvent Out("GraphicsTest error: " & EX.Message)
@@ -210,15 +213,17 @@ Namespace Testing
             RaiseEvent Out("Creating graphics object")
             ' Graphics.FromImage fails on indexed pixel formats; the three formats used here are
             ' not indexed.
-            Dim G As Graphics = Graphics.FromImage(B)
-            RaiseEvent Out("Drawing...")
-            G.Clear(Color.White)
-            G.DrawLine(Pens.Black, 0, 0, 100, 100)
-            G.Clear(Color.Black)
-            RaiseEvent Out("Drawing text...")
-            G.DrawString("Text", New Font("Arial", 12), Brushes.Black, 0, 0)
-            RaiseEvent Out("Disposing...")
-            G.Dispose()
+            Using G As Graphics = Graphics.FromImage(B)
+                RaiseEvent Out("Drawing...")
+                G.Clear(Color.White)
+                G.DrawLine(Pens.Black, 0, 0, 100, 100)
+                G.Clear(Color.Black)
+                RaiseEvent Out("Drawing text...")
+                Using TextFont As New Font("Arial", 12)
+                    G.DrawString("Text", TextFont, Brushes.Black, 0, 0)
+                End Using
+                RaiseEvent Out("Disposing...")
+            End Using
 		End Sub
 
         ''' <summary>
@@ -235,6 +240,7 @@ Namespace Testing
                 ' The window handle given to the constructor is needed for the cooperative level;
                 ' Normal is the least restrictive level.
                 device.SetCooperativeLevel(Handle, CooperativeLevel.Normal)
+                device.Dispose()
             Catch ex As Exception
                 RaiseEvent Out("Device test error: " & ex.Message)
 			End Try
@@ -288,6 +294,7 @@ Namespace Testing
                 CreateBuffer(Format, CInt(Latency), device, True, True, True, False)
 
                 CreateBuffer(Format, CInt(Latency), device, True, True, True, True)
+                device.Dispose()
 			Catch EX As Exception
 				RaiseEvent Out("BufferTest error: " & EX.Message)
 			End Try
@@ -321,6 +328,7 @@ Namespace Testing
 			B1.ControlVolume = ControlVolume
 			' The buffer is only created, never played; construction succeeding is the check.
 			Dim Buffer As New SecondaryBuffer(B1, Device)
+			Buffer.Dispose()
 		End Sub
 	End Class
 End Namespace

@@ -89,10 +89,10 @@ Namespace Filters.DSP
                 Dim DecayProgress As Single = (PhaseTime / DecayTime)
                 Return (1.0F - (DecayProgress * (1.0F - SustainLevel)))
             End If
-            ' Fade falls linearly with total time since NoteOn. It stays 0, silencing the note,
-            ' once the sustain part reaches MaxSustainTime.
+            ' Fade falls linearly with the time spent in the sustain part. It stays 0, silencing
+            ' the note, once the sustain part reaches MaxSustainTime.
             If (PhaseTime < MaxSustainTime) Then
-                Fade = (1.0F - (Time / MaxSustainTime))
+                Fade = (1.0F - (PhaseTime / MaxSustainTime))
             End If
             Volume = (SustainLevel * Fade)
             Return Volume

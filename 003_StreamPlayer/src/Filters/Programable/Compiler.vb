@@ -158,6 +158,7 @@ Namespace Filters.Programable
             ConstDic.Clear()
             VarDic.Clear()
             FilterDic.Clear()
+            FilterDec.Clear()
 
             'Add Special Registers 
             For Each SP As String In [Enum].GetNames(GetType(ProgFilter.SpecialRegisters))
@@ -370,7 +371,8 @@ Namespace Filters.Programable
 
         ''' <summary>
         ''' Emits three-address tokens from the RPN list using a compile-time stack of register
-        ''' numbers. Every operator writes its result to the one register DestT.
+        ''' numbers. Every operator writes its result to the one register DestT, unless an earlier
+        ''' result still waits there, when it takes a register of its own.
         ''' </summary>
         Private Function ExecuteExpression(ByVal Expression As List(Of Token), ByVal Register As Integer) As List(Of Token)
             Dim RegStack As New Stack(Of Integer)
@@ -401,8 +403,12 @@ Namespace Filters.Programable
                         T.RegA = A
                         T.RegB = B
                         T.Dest = DestT
+                        If RegStack.Contains(DestT) Then
+                            RegPointer += 1
+                            T.Dest = RegPointer
+                        End If
                         Code.Add(T)
-                        RegStack.Push(DestT)
+                        RegStack.Push(T.Dest)
                 End Select
             Next
 

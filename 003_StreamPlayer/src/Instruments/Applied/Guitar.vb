@@ -224,7 +224,7 @@ Namespace Instruments.Applied
                     ' Position along the burst as a 0 to 1 fraction: the level rises over the
                     ' first 10 % and falls linearly to 0 at the end.
                     Vol = CalcBrustVolume(0.1, 0, I / Player.DelayLine.Length)
-                    Brust.Write(Filters.Filter.Clamp(PickLP.Process(Short1) * Vol * (PickVol * 0.5!)))
+                    Brust.Write(Filters.Filter.Clamp(PickLP.Process(Short1) * Vol * (PickVol * 0.5!) * Force))
                 Next
 
 

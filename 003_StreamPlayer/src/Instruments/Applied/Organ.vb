@@ -42,7 +42,7 @@ Namespace Instruments.Applied
             Buffer.Filter(Samples)
             Dim I As Integer, S As Int16
             For I = 0 To Samples - 1
-                S = Note1.Process(0)
+                S = Note1.Process(0) + Note2.Process(0)
                 ' Recording the same sample that is mixed keeps a later reuse from the pool
                 ' identical to this note.
                 RenderValue(S)

@@ -13,6 +13,7 @@ Namespace Instruments.Rendering
         Public Sub New(ByVal PitchOffset As Integer, Note As RenderedNote, ByVal Volume As Single)
             MyBase.new(PitchOffset)
             RenderedNote = Note
+            Me.Volume = Volume
         End Sub
 
         ''' <summary>

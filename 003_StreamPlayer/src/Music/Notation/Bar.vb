@@ -41,11 +41,19 @@ Public Class Bar
     Return B.Pitch - A.Pitch
   End Function
 
+  ''' <summary>
+  ''' The beat starts where the beat at Index started, and the beats after it move on by its
+  ''' duration.
+  ''' </summary>
   Public Sub InsertBeat(ByVal Index As Integer, ByVal Beat As Beat)
     Beat.Position = Me.PlayingDuration
+    If Index < Beats.Count Then Beat.Position = Beats(Index).Position
     Beat.Bar = Me
     Beat.Notes.Sort(AddressOf BeatNoteSorter)
     Beats.Insert(Index, Beat)
+    For i As Integer = Index + 1 To Beats.Count - 1
+      Beats(i).Position += Beat.Duration
+    Next
   End Sub
 
   ''' <summary>

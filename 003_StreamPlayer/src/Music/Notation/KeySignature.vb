@@ -136,15 +136,16 @@ Public Class KeySignature
   ''' all-natural key gives 5 again.
   ''' </summary>
   Public Function GetNoteByAbsuluteIndex(ByVal NoteIndex As Integer) As Note
-    Dim Q As Integer = Math.Sign(NoteIndex)
-    Dim I As Integer = (NoteIndex + 9) * Q \ (12 * Q)
+    Dim I As Integer = Math.Floor((NoteIndex + 9) / 12)
     Dim J As Integer = NoteIndex - I * 12
     Dim K As Integer = NaturalRelatives(J + 9)
     Dim Dist As Integer = NoteDistances(K)
     Dim Accid As NoteAccident = Accidents(K)
-    ' AccidKey is the semitone distance from the letter's natural. With a natural letter, 1 gives
-    ' Sharp and 0 sets nothing.
+    ' AccidKey is the semitone distance from the letter as the key alters it. With a natural
+    ' letter, 1 gives Sharp and 0 sets nothing; the natural of an altered letter gives Natural.
     Dim AccidKey As Integer = J - Dist
+    If Accid = NoteAccident.Sharp Then AccidKey -= 1
+    If Accid = NoteAccident.Flat Then AccidKey += 1
     Dim R As New Note
     R.Pitch = K + I * 7 - 4
     Select Case Accid

@@ -380,7 +380,7 @@ Namespace Music.Notation
             DefaultTime.NotesPerBar = 4
             DefaultTime.NoteInvDuration = 4
             KeySignature = New KeySignature
-            Beats.Clear()
+            Bars.Clear()
             Position = 0
             TrackDuration = 0
 

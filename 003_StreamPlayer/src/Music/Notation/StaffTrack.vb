@@ -188,10 +188,12 @@ Namespace Music.Notation
         End Sub
 
         ''' <summary>
-        ''' Reading stops at the closing Voice element.
+        ''' Reading stops at the closing Voice element; an empty Voice element has none and holds
+        ''' no phrases.
         ''' </summary>
         Public Sub Load(ByVal Reader As System.Xml.XmlReader)
             Staffs.Clear()
+            If Reader.IsEmptyElement Then Return
 
             With Reader
                 Do While .Read

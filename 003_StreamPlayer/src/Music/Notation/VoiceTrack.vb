@@ -161,15 +161,16 @@ Namespace Music.Notation
                     Instrument.Voices.Add(New VoicePlayer(Instrument))
                 Next
             ElseIf Diference < 0 AndAlso Tracks.Count > 0 Then
-                For i As Integer = 1 To -Diference
-                    Instrument.Voices.RemoveAt(0)
-                Next
-
-                For i As Integer = (Tracks.Count - 1) To Instrument.Voices.Count - 1
+                ' The voices about to be removed release their notes first.
+                For i As Integer = 0 To -Diference - 1
                     Dim Voice As VoicePlayer = Instrument.Voices(i)
                     If Voice.Notes.Count > 0 Then
                         Voice.KillNotes()
                     End If
+                Next
+
+                For i As Integer = 1 To -Diference
+                    Instrument.Voices.RemoveAt(0)
                 Next
             End If
         End Sub

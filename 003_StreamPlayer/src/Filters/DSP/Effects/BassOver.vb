@@ -23,9 +23,7 @@ Namespace Filters.DSP.Effects
             Dim A As Int16 = CenterSignal.Process(Inputs)
 
 
-            ' The same PreLP is fed twice per input sample, so its state advances two steps per
-            ' sample.
-            A = PreLP.Process(PreLP.Process(A))
+            A = PreLP.Process(A)
             Dim B As Int16 = PostLP.Process(A)
             Outputs = B
         End Sub

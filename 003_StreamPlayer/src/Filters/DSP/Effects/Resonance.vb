@@ -14,10 +14,8 @@ Namespace Filters.DSP.Effects
             B = 0.65
         End Sub
 
-        ''' <summary>
-        ''' This overload leaves A and B at their byte default of 0.
-        ''' </summary>
         Public Sub New(ByVal TimeInMs As Single, ByVal SamplesPerSecond As Int32)
+            Me.New()
             SetDelayTime(TimeInMs, SamplesPerSecond)
         End Sub
 

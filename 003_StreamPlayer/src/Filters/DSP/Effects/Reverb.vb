@@ -34,8 +34,7 @@ Namespace Filters.DSP.Effects
             Delay.Write(ave)
             ' The smoothing rate aims at 0.01 plus up to 0.5, growing with the center's magnitude.
             SlowSignalCenter = Filter.Lerp(SlowSignalCenter, 0.01 + (Math.Abs(AverageSignalCenter / Int16.MaxValue) * 0.5), 0.01)
-            ' LP is fed here a second time per sample, so its state advances twice.
-            AverageSignalCenter = Filter.Clamp(Filter.Lerp(AverageSignalCenter, LP.Process(Average), SlowSignalCenter))
+            AverageSignalCenter = Filter.Clamp(Filter.Lerp(AverageSignalCenter, LP2.Process(Average), SlowSignalCenter))
             Outputs = Filter.Clamp(avToInputs + Inputs)
         End Sub
 

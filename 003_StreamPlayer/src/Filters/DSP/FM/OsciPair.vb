@@ -83,7 +83,7 @@ Namespace Filters.DSP.FM
                 OsciPair.Modulator1.Amplitude = 0
                 OsciPair.Modulator2.Amplitude = 0.05
                 OsciPair.FreqMul = 0.5
-                OsciPair.Modulator2.Type = OscillatorType.Square
+                OsciPair.ModType = OscillatorType.Square
                 Pad = OsciPair
             End Get
         End Property
@@ -237,13 +237,11 @@ Namespace Filters.DSP.FM
                     If Modulator1.Amplitude > 0 Then
                         Out1 = Enveolpe.Process(Modulator1.Process(NewFreq * FreqScale * SubModFreqRel))
                     End If
+                    Out1 = (((Out1 / 32768.0!) ^ ModPow) * Int16.MaxValue)
 
                     ' Modulator1's output, times 0.8, bends Modulator2's frequency input.
                     Out2 = Enveolpe.Process(Modulator2.Process(NewFreq * FreqScale * ModFreqRel + Out1 * 0.8))
                 End If
-
-                Out1 = (((Out1 / 32768.0!) ^ ModPow) * Int16.MaxValue)
-
 
                 If UseLP Then
                     LP.Beta = 0.05

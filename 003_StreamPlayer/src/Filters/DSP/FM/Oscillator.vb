@@ -56,7 +56,7 @@ Namespace Filters.DSP.FM
 
 
         Private Function SquareFunc(ByVal FreqTime As Double) As Int16
-            FreqTime = (FreqTime / CounterScale) Mod 2
+            FreqTime = Math.Abs(FreqTime / CounterScale) Mod 2
             ' DutyCycle 0.5 gives a limit of 1, so the wave is high for the first half of the 0..2
             ' period.
             Dim Limit As Double = DutyCycle * 2
