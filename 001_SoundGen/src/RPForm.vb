@@ -136,11 +136,13 @@ Public Class RPForm
             ' the zero line.
             L = GetOsciPos(0, 0)
             Dim Index As Integer
+            Dim TracePen As New Pen(Me.ForeColor)
             For Index = 0 To OsciData.Length - 1
                 P = GetOsciPos(Index Mod OsciData.Length, OsciData(Index))
-                GG.DrawLine(New Pen(Me.ForeColor), L, P)
+                GG.DrawLine(TracePen, L, P)
                 L = P
             Next
+            TracePen.Dispose()
             GG.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
             DrawString(GG, Math.Floor(PreBeat) & " + " & Beat & "/4", BeatFont, 0, 0)
             If CheckBox2.Checked Then
@@ -154,11 +156,15 @@ Public Class RPForm
                 EDis = 10
                 ' This is a 32 pixel light kept 10 pixels in from the panel's bottom-right corner.
                 El = New Rectangle(CInt(Panel1.Width - Siz - EDis), CInt(Panel1.Height - Siz - EDis), CInt(Siz), CInt(Siz))
-                GG.FillEllipse(New SolidBrush(Color.FromArgb(CInt(Bright * 155 + 100), Color.Red)), El)
+                Dim Light As New SolidBrush(Color.FromArgb(CInt(Bright * 155 + 100), Color.Red))
+                GG.FillEllipse(Light, El)
+                Light.Dispose()
 
             End If
 
         End If
+        BeatFont.Dispose()
+        DistorFont.Dispose()
 
     End Sub
 

@@ -158,17 +158,21 @@ Public Class TrackMan
     Private Sub SaveFile(ByVal File As String)
         ' FileMode.Create truncates an existing file before writing.
         Dim SaveForm As New IO.FileStream(File, IO.FileMode.Create)
-        Dim Settings As New Xml.XmlWriterSettings
-        Settings.Indent = True
-        Settings.IndentChars = " "
-        Settings.NewLineChars = ControlChars.NewLine
-        Settings.OmitXmlDeclaration = True
-        Dim aXmlWriter As Xml.XmlWriter = Xml.XmlWriter.Create(SaveForm, Settings)
-        TrackManagerControl1.Tracks.Save(aXmlWriter)
-        ' The writer is flushed and closed before the stream, so buffered XML reaches the file.
-        aXmlWriter.Flush()
-        aXmlWriter.Close()
-        SaveForm.Close()
+        Try
+            Dim Settings As New Xml.XmlWriterSettings
+            Settings.Indent = True
+            Settings.IndentChars = " "
+            Settings.NewLineChars = ControlChars.NewLine
+            Settings.OmitXmlDeclaration = True
+            Dim aXmlWriter As Xml.XmlWriter = Xml.XmlWriter.Create(SaveForm, Settings)
+            TrackManagerControl1.Tracks.Save(aXmlWriter)
+            ' The writer is flushed and closed before the stream, so buffered XML reaches the file.
+            aXmlWriter.Flush()
+            aXmlWriter.Close()
+        Finally
+            ' The file is released even when writing fails.
+            SaveForm.Close()
+        End Try
     End Sub
     Private Sub OpenAction()
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -179,16 +183,24 @@ Public Class TrackMan
 
     ''' <summary>
     ''' This runs only after the player has stopped, so the song is never swapped during playback.
+    ''' A file that can't be opened or read is reported, and the song keeps what was read of it;
+    ''' the file is closed and the player restarted either way.
     ''' </summary>
     Private Sub PostOpenAction()
-        Dim OpenForm As New IO.FileStream(OpenFileDialog1.FileName, IO.FileMode.Open)
-        LastFile = OpenFileDialog1.FileName
-        Dim Settings As New Xml.XmlReaderSettings
-        Settings.IgnoreWhitespace = True
-        Settings.IgnoreComments = True
-        Dim aXmlReader As Xml.XmlReader = Xml.XmlReader.Create(OpenForm, Settings)
-        TrackManagerControl1.LoadSong(aXmlReader)
-        OpenForm.Close()
+        Dim OpenForm As IO.FileStream = Nothing
+        Try
+            OpenForm = New IO.FileStream(OpenFileDialog1.FileName, IO.FileMode.Open)
+            LastFile = OpenFileDialog1.FileName
+            Dim Settings As New Xml.XmlReaderSettings
+            Settings.IgnoreWhitespace = True
+            Settings.IgnoreComments = True
+            Dim aXmlReader As Xml.XmlReader = Xml.XmlReader.Create(OpenForm, Settings)
+            TrackManagerControl1.LoadSong(aXmlReader)
+        Catch Ex As Exception
+            MessageBox.Show(Ex.Message, Text)
+        Finally
+            If Not IsNothing(OpenForm) Then OpenForm.Close()
+        End Try
         StaffControl1.Staff = Nothing
         TrackManagerControl1.UpdateAll()
         TrackControl1.UpdateAll()

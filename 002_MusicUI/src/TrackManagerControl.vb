@@ -64,8 +64,12 @@ Public Class TrackManagerControl
     End Sub
 
     Public Sub LoadSong(ByVal Reader As Xml.XmlReader)
-        Tracks.Load(Reader)
-        SyncPlayerTracks()
+        ' The player follows the song even when reading stops part way.
+        Try
+            Tracks.Load(Reader)
+        Finally
+            SyncPlayerTracks()
+        End Try
     End Sub
 
     ''' <summary>

@@ -32,6 +32,7 @@ Namespace Drawing
             Dim Brush As New LinearGradientBrush(Rect, c1, c2, LinearGradientMode.Vertical)
 
             Graphics.FillRectangle(Brush, Rect)
+            Brush.Dispose()
         End Sub
 
 #End Region
@@ -40,7 +41,9 @@ Namespace Drawing
 
             Dim newRect As New System.Drawing.RectangleF(Rect.X + 0.5, Rect.Y + 0.5, Rect.Width, Rect.Height)
 
-            Graphics.FillRectangle(New SolidBrush(Color), newRect)
+            Dim Fill As New SolidBrush(Color)
+            Graphics.FillRectangle(Fill, newRect)
+            Fill.Dispose()
 
             DrawDarkGradient(Rect)
         End Sub
