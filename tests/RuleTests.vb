@@ -1,6 +1,9 @@
 Imports System.Threading
 Imports StreamPlayer
 Imports StreamPlayer.Data
+Imports StreamPlayer.Filters.DSP
+Imports StreamPlayer.Filters.DSP.Effects
+Imports StreamPlayer.Music.Notation
 Imports StreamPlayer.Sound
 Imports Xunit
 
@@ -75,6 +78,32 @@ Public Class RuleTests
         Dim Plain As WaveFileBufferRead = WavFileReader.GetWavFileReaderFromPlainData(New IO.MemoryStream(BitConverter.GetBytes(-5S))).GetReader()
         Assert.True(Plain.Read(L, R) AndAlso L = -5 AndAlso R = -5)
         Assert.False(Plain.Read(L, R))
+    End Sub
+
+    <Fact>
+    Public Sub NotesAndBeatsLandWhereTheyPlay()
+        ' Every semitone gives a step and accident that play it again, in the natural key and in
+        ' one with F sharp and B flat.
+        For Each Key As KeySignature In {New KeySignature, New KeySignature With {.F = NoteAccident.Sharp, .B = NoteAccident.Flat}}
+            For Index As Integer = -30 To 30
+                Dim Note As Note = Key.GetNoteByAbsuluteIndex(Index)
+                Assert.Equal(Index, Key.GetNoteIndex(Note.Pitch, 0, Note.Accidents))
+            Next
+        Next
+        ' A beat inserted at the front starts the bar, and the others move on by its length.
+        Dim Bar As New Bar
+        Bar.AddBeat(New Beat(1))
+        Bar.AddBeat(New Beat(1))
+        Bar.InsertBeat(0, New Beat(0.5))
+        Assert.Equal(New Double() {0, 0.5, 1.5}, Bar.Beats.Select(Function(B) B.Position))
+    End Sub
+
+    <Fact>
+    Public Sub EffectsAndGainsKeepTheirLevels()
+        ' A resonance built for its delay time passes its input on.
+        Assert.InRange(New Resonance(10, 44100).Process(1000), 400S, 600S)
+        ' A large gain comes back from its byte.
+        Assert.Equal(CByte(200), DSPFilter.FMath.ToLargeByte(DSPFilter.FMath.ToLargeSingle(200)))
     End Sub
 
     <Fact>

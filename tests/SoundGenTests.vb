@@ -57,11 +57,18 @@ Public Class SoundGenTests
         Assert.True(WaitFor(Function() Song.Tracks.Count = 0 AndAlso Window.Text = " - TrackManForm"))
         Assert.Same(Song, Manager.Tracks)
 
+        ' A file that can't be read is reported, and the player runs again for the next open.
+        Dim Malformed As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(Malformed, "<Song><Track><Instrument>Piano</Instrument><Voice><Phrase><Position>x</Position>")
+        OpenFile(Window, Malformed)
+        Dim Reported As Boolean
         WhenDialog(Sub(Dialog)
-                       AllIn(Dialog).OfType(Of ComboBox)().First(Function(C) C.DropDownStyle = ComboBoxStyle.DropDown).Text = Path
-                       AllIn(Dialog).OfType(Of Button)().First(Function(B) B.Text = "Open").PerformClick()
+                       Reported = (Dialog.Text = Window.Text)
+                       Dialog.Close()
                    End Sub)
-        ClickItem(Window, "Open")
+        Assert.True(WaitFor(Function() Reported))
+
+        OpenFile(Window, Path)
         Assert.True(WaitFor(Function() Song.Tracks.Count = 1))
         Assert.Equal(IO.Path.GetFileNameWithoutExtension(Path) & " - TrackManForm", Window.Text)
         Assert.Equal(2, Song.Tracks(0).Tracks(0).Staffs(0).Bars(0).Beats.Count)
@@ -74,6 +81,17 @@ Public Class SoundGenTests
 
         Window.Close()
         Assert.True(WaitFor(Function() Window.IsDisposed))
+    End Sub
+
+    ''' <summary>
+    ''' Opens the file through the Open item and its file dialog.
+    ''' </summary>
+    Private Shared Sub OpenFile(ByVal Window As TrackMan, ByVal Path As String)
+        WhenDialog(Sub(Dialog)
+                       AllIn(Dialog).OfType(Of ComboBox)().First(Function(C) C.DropDownStyle = ComboBoxStyle.DropDown).Text = Path
+                       AllIn(Dialog).OfType(Of Button)().First(Function(B) B.Text = "Open").PerformClick()
+                   End Sub)
+        ClickItem(Window, "Open")
     End Sub
 
     <Fact>

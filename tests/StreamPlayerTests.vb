@@ -1,5 +1,7 @@
 Imports StreamPlayer
 Imports StreamPlayer.Data
+Imports StreamPlayer.Filters.DSP.FM
+Imports StreamPlayer.Filters.Programable
 Imports StreamPlayer.Instruments
 Imports StreamPlayer.Instruments.Applied
 Imports StreamPlayer.Instruments.Rendering
@@ -44,16 +46,27 @@ Public Class StreamPlayerTests
         Next
         ' The drum kit's samples are blank placeholders here: its notes play them without fault.
         Filtered(InstrumentFactory.GetInstrument("Drum kit"), 5)
+        ' A string plucked with half the force sounds about half as loud.
+        Dim Loud As Integer = Filtered(InstrumentFactory.GetInstrument("Nylon guitar"), 0).Left.Data.Max(Function(V) Math.Abs(CInt(V)))
+        Dim Soft As Integer = Filtered(InstrumentFactory.GetInstrument("Nylon guitar"), 0, 0.5).Left.Data.Max(Function(V) Math.Abs(CInt(V)))
+        Assert.InRange(Soft, Loud \ 3, Loud * 2 \ 3)
+        ' The synth bass shapes its modulator by ModPow 7; with 1 it sounds otherwise.
+        Dim Shaped As OsciPair = OsciPair.SynthBass
+        Dim Plain As OsciPair = OsciPair.SynthBass
+        Plain.ModPow = 1
+        Shaped.Enveolpe.NoteOn()
+        Plain.Enveolpe.NoteOn()
+        Assert.NotEqual(Enumerable.Range(0, 2000).Select(Function(I) Shaped.Process(0)).ToArray(), Enumerable.Range(0, 2000).Select(Function(I) Plain.Process(0)).ToArray())
     End Sub
 
     ''' <summary>
     ''' A tenth of a second of one note of Instrument.
     ''' </summary>
-    Private Function Filtered(ByVal Instrument As Instrument, ByVal NoteIndex As Integer) As StereoBuffer
+    Private Function Filtered(ByVal Instrument As Instrument, ByVal NoteIndex As Integer, Optional ByVal Force As Single = 1) As StereoBuffer
         Dim Buffer As New StereoBuffer(4410)
         Dim Voice As New VoicePlayer(Instrument)
         Instrument.Voices.Add(Voice)
-        Voice.NoteOn(NoteIndex, 1, 1)
+        Voice.NoteOn(NoteIndex, Force, 1)
         Buffer.ClearRange(4410)
         Instrument.Filter(Buffer, 4410)
         Return Buffer
@@ -68,6 +81,15 @@ Public Class StreamPlayerTests
         Assert.InRange(Left.Max(), 15500, 16800)
         Dim Rising As Integer = Enumerable.Range(1, Left.Length - 1).Count(Function(I) Left(I - 1) < 0 AndAlso Left(I) >= 0)
         Assert.InRange(Rising, 43, 45)
+        ' A sum of two products keeps both (500 + 1000), and a second compile starts its filters
+        ' afresh.
+        Dim Program As New ProgFilter With {.Enabled = True}
+        Program.SetCode("Out = 1000 * 0.5F + 2000 * 0.5F")
+        Assert.Equal(1500S, Program.Process(0))
+        Dim Compiler As New Compiler
+        Compiler.Compile("FILTER osc = Oscillator(Sine, 1)")
+        Compiler.Compile("FILTER osc = Oscillator(Sine, 1)")
+        Assert.Single(Compiler.FilterDec)
     End Sub
 
     <Fact>
@@ -116,10 +138,27 @@ Public Class StreamPlayerTests
     End Sub
 
     <Fact>
+    Public Sub AVoiceLeftOverReleasesItsNotesAndTheOneInUseKeepsThem()
+        Dim Track As VoiceTrack = MakeTrack("Piano")
+        Dim LeftOver As New VoicePlayer(Track.Instrument)
+        Dim InUse As New VoicePlayer(Track.Instrument)
+        Track.Instrument.Voices.AddRange({LeftOver, InUse})
+        LeftOver.NoteOn(0, 1, 1)
+        InUse.NoteOn(0, 1, 1)
+        Track.Play()
+        Track.Update(120, 0.01)
+        Assert.Same(InUse, Track.Instrument.Voices.Single())
+        Assert.True(InUse.Notes.Single().IsPressed)
+        Assert.False(LeftOver.Notes.Single().IsPressed)
+    End Sub
+
+    <Fact>
     Public Sub ASavedSongLoadsTheSame()
         Dim Song As New Song
         Song.AddTrack(MakeTrack("Piano", 1, 2))
         Song.AddTrack(MakeTrack("Nylon guitar", 3))
+        ' A voice with no phrases is written as an empty element.
+        Song.Tracks(0).AddVoice(New StaffTrack)
         Dim Staff As Staff = Song.Tracks(0).Tracks(0).Staffs(0)
         Staff.Position = 2
         Staff.KeySignature.F = NoteAccident.Sharp
@@ -142,6 +181,13 @@ Public Class StreamPlayerTests
         Assert.Equal(0.5F, LoadedBeat.Notes(0).Force)
         Assert.Equal(SustainPedal.SustainOn, LoadedBeat.BeatMods)
         Assert.Equal("Nylon guitar", Loaded.Tracks(1).Instrument.Name)
+        ' A phrase read again into a staff replaces its bars.
+        Dim Again As Staff = Loaded.Tracks(0).Tracks(0).Staffs(0)
+        Using Reader As Xml.XmlReader = Xml.XmlReader.Create(New IO.StringReader(Saved), New Xml.XmlReaderSettings With {.IgnoreWhitespace = True})
+            Reader.ReadToFollowing("Phrase")
+            Again.Load(Reader)
+        End Using
+        Assert.Equal(2, Again.Bars.Count)
     End Sub
 
     Private Function SaveText(ByVal Song As Song) As String
