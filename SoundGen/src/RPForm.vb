@@ -185,7 +185,7 @@ Public Class RPForm
 
         X = CDbl(Index) / CDbl(OsciData.Length) * Panel1.Width
         ' A value of 32767 maps to the top edge, 0 to the middle and -32768 to the bottom edge.
-        Y = (CDbl(Value) / -32768 * 0.5 + 0.5) * Panel1.Height
+        Y = (CDbl(Value) / Short.MinValue * 0.5 + 0.5) * Panel1.Height
         GetOsciPos = New Point(CInt(X), CInt(Y))
     End Function
 

@@ -16,8 +16,7 @@ Namespace Filters
         ''' 32768).
         ''' </summary>
         Shared Function GenerateTable(ByVal Generator As Func1) As Short()
-            Const a As Integer = 65535
-            Dim A1(a) As Short
+            Dim A1(UShort.MaxValue) As Short
             Dim B As Integer = Short.MinValue
             For C As Integer = 0 To A1.Length - 1
                 A1(C) = Generator.Invoke(B)
@@ -30,10 +29,9 @@ Namespace Filters
         ''' argument 0..255.
         ''' </summary>
         Shared Function GenerateTable(ByVal Generator As Func2) As Short(,)
-            Const a As Integer = 65535
-            Dim A1(a, 255) As Short
+            Dim A1(UShort.MaxValue, 255) As Short
             Dim B As Integer = Short.MinValue
-            For C As Integer = 0 To a
+            For C As Integer = 0 To UShort.MaxValue
                 For E As Integer = 0 To 255
                     A1(C, E) = Generator.Invoke(B, E)
                 Next

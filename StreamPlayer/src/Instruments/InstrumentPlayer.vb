@@ -53,7 +53,7 @@ Namespace Instruments
             ' RealPlayPos about 300 to 400 ms behind PlayingPosition. With dt = 0.1, the fourth
             ' update drops the first entry and reports the position from the first update. Before
             ' that, RealPlayPos stays 0.
-            While Delay >= 400
+            While Delay >= Latency
                 Dim CurrentDelay, CurrentPos As Single
 
                 CurrentDelay = PlayPosDtDelay.Dequeue

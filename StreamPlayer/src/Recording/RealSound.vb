@@ -91,7 +91,7 @@ Namespace Recording
                         End If
                     End If
                     Dim Intern As Double = Math.Sin(Time * Math.PI * 2 * FinalFrec * 16) + Math.Sin(Time * Math.PI * 2 * FinalFrec)
-                    Value = CInt(Value + Base * Intern * 32767 * 0.5)
+                    Value = CInt(Value + Base * Intern * Short.MaxValue * 0.5)
                 End If
 
                 UpdateActualIndex()

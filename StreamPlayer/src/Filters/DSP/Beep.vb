@@ -50,12 +50,12 @@ Namespace Filters.DSP
                 ' 32767.
                 For i = 0 To SineTable.Capacity - 1
                     Dim dI As Double = Math.Sin(i / SineTable.Capacity * Math.PI * 2)
-                    Dim vF As Double = dI * 32767
+                    Dim vF As Double = dI * Short.MaxValue
                     SineTable.Write(vF)
 
                     ' Scaling by 2 stretches Triangle's 0..2 period across the whole table.
                     dI = Triangle(i / SineTable.Capacity * 2)
-                    vF = dI * 32767
+                    vF = dI * Short.MaxValue
                     TriangleTable.Write(vF)
                 Next
             End If

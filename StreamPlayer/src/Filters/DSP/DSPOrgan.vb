@@ -2,12 +2,12 @@ Namespace Filters.DSP
     Public Class DSPOrgan
         Inherits StreamPlayer.Filters.DSP.DSPFilter
         Dim B1 As New BasicOscillator(1 / 4.0)
-        Dim B2 As New BasicOscillator(1 / 4.0 * 1.4983071)
+        Dim B2 As New BasicOscillator(1 / 4.0 * Music.MusicHelper.Fifth)
         Dim A1 As New BasicOscillator(1)
-        Dim A2 As New BasicOscillator(1 / 4.0 * 1.4983071 * 2)
+        Dim A2 As New BasicOscillator(1 / 4.0 * Music.MusicHelper.Fifth * 2)
 
         Dim A3 As New BasicOscillator(2)
-        Dim A4 As New BasicOscillator(2 / 4.0 * 1.4983071 * 2)
+        Dim A4 As New BasicOscillator(2 / 4.0 * Music.MusicHelper.Fifth * 2)
         Dim Env As New Envelope(10, 100, 0.7, 10)
         Sub NoteOn()
             Env.NoteOn()
@@ -20,7 +20,7 @@ Namespace Filters.DSP
         Public Overrides Sub Process()
             ' Tr output, scaled to at most ±0.05, is passed as the bend amount and the bent
             ' frequency is rounded.
-            Dim Tt As Single = Math.Round(StreamPlayer.Music.MusicHelper.CalcBendFreq(Freq, Tr.Process(4) / 32767 * 0.05F))
+            Dim Tt As Single = Math.Round(StreamPlayer.Music.MusicHelper.CalcBendFreq(Freq, Tr.Process(4) / Short.MaxValue * 0.05F))
             A1.Type = DSP.FM.OscillatorType.Sine
             A2.Type = DSP.FM.OscillatorType.Sine
             A3.Type = DSP.FM.OscillatorType.Sine

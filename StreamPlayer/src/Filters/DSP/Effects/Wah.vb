@@ -25,7 +25,7 @@ Namespace Filters.DSP.Effects
             Freq2 = 1000
             ' The sweep source peaks at plus or minus 16383, so the position runs from 0.25 to
             ' 0.75 between Freq1 and Freq2.
-            Dim Freq As Single = Filter.Lerp(Freq1, Freq2, (CrevalInput / 32767.0 * 0.5 + 0.5))
+            Dim Freq As Single = Filter.Lerp(Freq1, Freq2, (CrevalInput / Short.MaxValue * 0.5 + 0.5))
             ' New coefficients are written into the same BandPass, so its state carries across the
             ' sweep.
             BiQuad.BandPassFilterConstantSkirtGain(44100, Freq, 5, BandPass)

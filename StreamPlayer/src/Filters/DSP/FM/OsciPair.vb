@@ -221,7 +221,7 @@ Namespace Filters.DSP.FM
                 LFO.SetFrequency(Freq / 16, 44100)
                 ' The LFO peaks at plus or minus 16383 (Beep amplitude 0.5), which maps the duty
                 ' cycle to roughly 0.425 to 0.475.
-                Oscilator.DutyCycle = (LFO.Process(0) / -32768 * 0.5 + 0.5) * 0.1 + 0.4
+                Oscilator.DutyCycle = (LFO.Process(0) / Short.MinValue * 0.5 + 0.5) * 0.1 + 0.4
 
                 ' Types are reapplied every sample, so a Type set directly on one of these
                 ' oscillators is overwritten.

@@ -60,8 +60,8 @@ Namespace Filters.DSP.FM
             ' DutyCycle 0.5 gives a limit of 1, so the wave is high for the first half of the 0..2
             ' period.
             Dim Limit As Double = DutyCycle * 2
-            If FreqTime < Limit Then Return 32767
-            Return -32767
+            If FreqTime < Limit Then Return Short.MaxValue
+            Return -Short.MaxValue
         End Function
 
         ''' <summary>

@@ -15,7 +15,7 @@ Namespace Filters.DSP.Subtractive
             S += Buffer.ReadDelay(2)
             ' Limiting to -32767 before negating avoids the -32768 case, which has no positive
             ' Short.
-            S = -Math.Max(S, CShort(-32767))
+            S = -Math.Max(S, -Short.MaxValue)
 
             Outputs = FMath.Add([IS], S)
         End Sub

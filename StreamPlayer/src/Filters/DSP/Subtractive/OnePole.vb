@@ -45,7 +45,7 @@ Namespace Filters.DSP.Subtractive
                 X2 = FMath.Multiply(UnitDelay, bAlpha)
             Else
                 ' Limiting to -32767 first avoids negating -32768, which has no positive Short.
-                X2 = FMath.Multiply(-Math.Max(UnitDelay, CShort(-32767)), bAlpha)
+                X2 = FMath.Multiply(-Math.Max(UnitDelay, -Short.MaxValue), bAlpha)
             End If
             Outputs = FMath.Add(X1, X2)
             UnitDelay = Outputs
