@@ -87,7 +87,7 @@ Public Class RPForm
     Dim Pressed As Boolean
 
     Public Sub DrawBuffer()
-        Buff = (DirectCast(Track.Sound, StreamSound).Stream.Left)
+        Buff = Track.Sound.Stream.Left
         Dim GG As Graphics
         Dim Bright As Single
         Dim Gray As Integer
@@ -122,7 +122,7 @@ Public Class RPForm
         Gray = CInt(25 + (Bright * 60))
         If Player.Tracks.Count > 0 Then
             Dim CurrentTick As Double
-            CurrentTick = CDbl(TImer.ElapsedTicks) / CDbl(Stopwatch.Frequency) * 1000
+            CurrentTick = TImer.ElapsedTicks / Stopwatch.Frequency * 1000
             TImer.Reset()
             TImer.Start()
             GG = Gr.Graphics
@@ -183,9 +183,9 @@ Public Class RPForm
         Dim X As Double
         Dim Y As Double
 
-        X = CDbl(Index) / CDbl(OsciData.Length) * Panel1.Width
+        X = Index / OsciData.Length * Panel1.Width
         ' A value of 32767 maps to the top edge, 0 to the middle and -32768 to the bottom edge.
-        Y = (CDbl(Value) / Short.MinValue * 0.5 + 0.5) * Panel1.Height
+        Y = (Value / Short.MinValue * 0.5 + 0.5) * Panel1.Height
         GetOsciPos = New Point(CInt(X), CInt(Y))
     End Function
 

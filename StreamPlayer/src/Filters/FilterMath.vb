@@ -43,8 +43,7 @@ Namespace Filters
         ''' Scales X by Y/255. Y = 255 keeps X, and Y = 51 gives about a fifth of it.
         ''' </summary>
         Private Function MultiplyGen(ByVal X As Short, ByVal Y As Byte) As Short
-            Dim A As Single = ToSingle(Y)
-            Return X * A
+            Return X * ToSingle(Y)
         End Function
         ''' <summary>
         ''' Inputs beyond about 1/100 of full scale (roughly 328) saturate. The peak output is

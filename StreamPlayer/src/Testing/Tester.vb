@@ -142,7 +142,7 @@ Namespace Testing
                 Dim I5 As Integer
                 For I5 = Short.MinValue To Short.MaxValue
                     ' Multiply is Shared, so it is called on the type rather than on M.
-                    FilterMath.Multiply(CShort(I5), CType(I5, Single))
+                    FilterMath.Multiply(CShort(I5), I5)
                 Next
 
                 RaiseEvent Out("Filter math Sin...")

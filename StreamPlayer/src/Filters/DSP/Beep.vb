@@ -50,13 +50,11 @@ Namespace Filters.DSP
                 ' 32767.
                 For i = 0 To SineTable.Capacity - 1
                     Dim dI As Double = Math.Sin(i / SineTable.Capacity * Math.PI * 2)
-                    Dim vF As Double = dI * Short.MaxValue
-                    SineTable.Write(vF)
+                    SineTable.Write(dI * Short.MaxValue)
 
                     ' Scaling by 2 stretches Triangle's 0..2 period across the whole table.
                     dI = Triangle(i / SineTable.Capacity * 2)
-                    vF = dI * Short.MaxValue
-                    TriangleTable.Write(vF)
+                    TriangleTable.Write(dI * Short.MaxValue)
                 Next
             End If
             Amplitude = 0.5
@@ -136,12 +134,10 @@ Namespace Filters.DSP
             End If
         End Function
         Public Overrides Sub Process()
-            Dim VAL As Single
             ' The fraction carries into SpeedErr, so steps vary between whole numbers around Speed
             ' but average Speed. For 99.77 the steps are 99 or 100.
             Dim TableStep As Int32 = Math.Floor(Speed) + Math.Floor(SpeedErr)
-            VAL = Speed - TableStep
-            SpeedErr += VAL
+            SpeedErr += Speed - TableStep
 
             If UsePulseWidth Then
                 Outputs = SquareFunc()

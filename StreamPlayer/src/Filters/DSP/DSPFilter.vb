@@ -35,8 +35,7 @@ Namespace Filters.DSP
         End Function
 
         Public Function ToMonoFilter() As Filters.Filter
-            Dim Imp As New Imps.MonoDSPImplementer(Me)
-            Return Imp
+            Return New Imps.MonoDSPImplementer(Me)
         End Function
 
 

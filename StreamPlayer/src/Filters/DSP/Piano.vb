@@ -28,18 +28,12 @@ Public Class Piano
 
         Dim s As New Effects.Reverb
 
-        Dim NewValue As Single
-
         Noise.ReadPosition = 0
 
         Brust.Clear()
 
         LastImpulse.Clear()
 
-        Dim NoiseLooped As Boolean = True
-        Dim Freq1 = GetFrequency(44100)
-        Const C796Hz As Integer = 880
-        Dim Factor As Single = Freq1 / C796Hz
         Dim f1, f2, f3 As Subtractive.TwoPole
 
         f1 = New Subtractive.TwoPole(0.9, 10)

@@ -63,9 +63,7 @@ Namespace Filters.Programable
 
             ' Mid is 1-based, hence the +1. For example, "  ab " gives StartIndex 2 and EndIndex
             ' 4, so Mid(Text, 3, 2) returns "ab".
-            Text = Mid(Text, StartIndex + 1, EndIndex - StartIndex)
-
-            Return Text
+            Return Mid(Text, StartIndex + 1, EndIndex - StartIndex)
         End Function
 
         ''' <summary>

@@ -209,8 +209,6 @@ Namespace Instruments.Applied
             ''' state between plucks.
             ''' </summary>
             Private Sub PluckString(ByVal Force As Single)
-                Dim Counts = 44100 / Player.DelayLine.Length
-
                 Brust.Clear()
                 Dim Rnd As New Random(Seed)
 
@@ -279,7 +277,7 @@ Namespace Instruments.Applied
 
             Public Overrides ReadOnly Property SupportRendering() As Boolean
                 Get
-                    Return Not DisableRendering And True
+                    Return Not DisableRendering
                 End Get
             End Property
         End Class
@@ -297,7 +295,6 @@ Namespace Instruments.Applied
 
             Public Sub New(ByVal NoteIndex As Integer, ByVal Force As Single, ByVal PickCutFreqMultiplier As Single, ByVal PickCutOffQ As Single, ByVal StringFilterFreq As Single, ByVal StringFilterQ As Single, ByVal SamplesPerSecond As Integer, ByVal Volume As Single, ByVal PitchOffset As Integer, ByVal SustainConstant As Single, ByVal Noise As PluckNoise, ByVal Seed As GuitarCharacter.GuitarSeed)
                 MyBase.New(PitchOffset)
-                Dim NewFreq As Single = MusicHelper.CalcNoteFreq(NoteIndex + PitchOffset)
 
                 G1 = New MonoGuitar(NoteIndex, Force, PickCutFreqMultiplier, PickCutOffQ, StringFilterFreq, StringFilterQ, SamplesPerSecond, Volume, PitchOffset, SustainConstant, Noise, -0.0025, Seed)
                 G2 = New MonoGuitar(NoteIndex, Force, PickCutFreqMultiplier, PickCutOffQ, StringFilterFreq, StringFilterQ, SamplesPerSecond, Volume, PitchOffset, SustainConstant, Noise, 0.0025, Seed)
@@ -364,7 +361,6 @@ Namespace Instruments.Applied
 
             Dim StrPerCic As Single
             Dim I As Integer
-            Dim Short1 As Short
 
             ' Samples per cycle at 44100 Hz: about 537.8 for 82 Hz and 100.2 for 440 Hz.
             StrPerCic = 44100 / Freq
@@ -372,8 +368,7 @@ Namespace Instruments.Applied
             ReDim Data(StrPerCic - 1)
 
             For I = 0 To StrPerCic - 1
-                Short1 = Rnd.NextDouble * Short.MaxValue + Rnd.NextDouble * Short.MinValue
-                Data(I) = Short1
+                Data(I) = Rnd.NextDouble * Short.MaxValue + Rnd.NextDouble * Short.MinValue
             Next
 
             Me.Frequency = Freq
@@ -384,10 +379,6 @@ Namespace Instruments.Applied
             Me.Frequency = Freq
 
 
-            Dim I1 As Short
-            Dim I2 As Short
-            Dim inSamples As Integer
-            Dim bit16 As Boolean = True
             Dim i As Integer = 0
             ' Size + 1 elements; the loop fills indices 0 through Size.
             ReDim Data(Reader.Size)

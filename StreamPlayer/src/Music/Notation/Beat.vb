@@ -115,7 +115,7 @@ Public Class Beat
     Writer.WriteElementString("Duration", Me.Duration)
     If Rasgado <> 1 Then Writer.WriteElementString("Rasgado", Me.Rasgado)
     If BeatMods <> SustainPedal.None Then _
-     Writer.WriteElementString("BeatMods", CType(BeatMods, SustainPedal).ToString)
+     Writer.WriteElementString("BeatMods", BeatMods.ToString)
     For Each Note As Note In Me.Notes
       Writer.WriteStartElement("Note")
       Note.Save(Writer)

@@ -202,38 +202,31 @@ Public Class KeySignature
             Select Case .Name
               Case "C"
                 Reader.Read()
-                Dim R As Object = [Enum].Parse(GetType(NoteAccident), Reader.Value)
-                Me.C = CType(R, NoteAccident)
+                Me.C = CType([Enum].Parse(GetType(NoteAccident), Reader.Value), NoteAccident)
                 Reader.Read()
               Case "D"
                 Reader.Read()
-                Dim R As Object = [Enum].Parse(GetType(NoteAccident), Reader.Value)
-                Me.D = CType(R, NoteAccident)
+                Me.D = CType([Enum].Parse(GetType(NoteAccident), Reader.Value), NoteAccident)
                 Reader.Read()
               Case "E"
                 Reader.Read()
-                Dim R As Object = [Enum].Parse(GetType(NoteAccident), Reader.Value)
-                Me.E = CType(R, NoteAccident)
+                Me.E = CType([Enum].Parse(GetType(NoteAccident), Reader.Value), NoteAccident)
                 Reader.Read()
               Case "F"
                 Reader.Read()
-                Dim R As Object = [Enum].Parse(GetType(NoteAccident), Reader.Value)
-                Me.F = CType(R, NoteAccident)
+                Me.F = CType([Enum].Parse(GetType(NoteAccident), Reader.Value), NoteAccident)
                 Reader.Read()
               Case "G"
                 Reader.Read()
-                Dim R As Object = [Enum].Parse(GetType(NoteAccident), Reader.Value)
-                Me.G = CType(R, NoteAccident)
+                Me.G = CType([Enum].Parse(GetType(NoteAccident), Reader.Value), NoteAccident)
                 Reader.Read()
               Case "A"
                 Reader.Read()
-                Dim R As Object = [Enum].Parse(GetType(NoteAccident), Reader.Value)
-                Me.A = CType(R, NoteAccident)
+                Me.A = CType([Enum].Parse(GetType(NoteAccident), Reader.Value), NoteAccident)
                 Reader.Read()
               Case "B"
                 Reader.Read()
-                Dim R As Object = [Enum].Parse(GetType(NoteAccident), Reader.Value)
-                Me.B = CType(R, NoteAccident)
+                Me.B = CType([Enum].Parse(GetType(NoteAccident), Reader.Value), NoteAccident)
                 Reader.Read()
             End Select
           Case XmlNodeType.EndElement

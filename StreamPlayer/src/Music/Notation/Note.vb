@@ -9,8 +9,7 @@ Namespace Music.Notation
 Public Structure DrawableProps
   Public Property Position() As Point
     Get
-      Dim P As New Point(Bounds.X, Bounds.Y)
-      Return P
+      Return New Point(Bounds.X, Bounds.Y)
     End Get
     Set(ByVal value As Point)
       Bounds.X = value.X
