@@ -82,7 +82,7 @@ Public Class RPForm
     End Sub
 
     Dim Buff As New CircularBuffer(60000)
-    Dim TImer As New Stopwatch
+    Dim Timer As New Stopwatch
 
     Dim Pressed As Boolean
 
@@ -122,9 +122,9 @@ Public Class RPForm
         Gray = CInt(25 + (Bright * 60))
         If Player.Tracks.Count > 0 Then
             Dim CurrentTick As Double
-            CurrentTick = TImer.ElapsedTicks / Stopwatch.Frequency * 1000
-            TImer.Reset()
-            TImer.Start()
+            CurrentTick = Timer.ElapsedTicks / Stopwatch.Frequency * 1000
+            Timer.Reset()
+            Timer.Start()
             GG = Gr.Graphics
             GG.Clear(Color.FromArgb(Gray, Gray, Gray))
             Buff.Peek(OsciData, OsciData.Length)

@@ -16,28 +16,28 @@ Namespace Filters
         ''' 32768).
         ''' </summary>
         Shared Function GenerateTable(ByVal Generator As Func1) As Short()
-            Dim A1(UShort.MaxValue) As Short
-            Dim B As Integer = Short.MinValue
-            For C As Integer = 0 To A1.Length - 1
-                A1(C) = Generator.Invoke(B)
-                B += 1
+            Dim Table(UShort.MaxValue) As Short
+            Dim Value As Integer = Short.MinValue
+            For Index As Integer = 0 To Table.Length - 1
+                Table(Index) = Generator.Invoke(Value)
+                Value += 1
             Next
-            Return A1
+            Return Table
         End Function
         ''' <summary>
         ''' Builds 65536 by 256 entries, about 32 MB of Shorts. The second index is the byte
         ''' argument 0..255.
         ''' </summary>
         Shared Function GenerateTable(ByVal Generator As Func2) As Short(,)
-            Dim A1(UShort.MaxValue, 255) As Short
-            Dim B As Integer = Short.MinValue
-            For C As Integer = 0 To UShort.MaxValue
-                For E As Integer = 0 To 255
-                    A1(C, E) = Generator.Invoke(B, E)
+            Dim Table(UShort.MaxValue, 255) As Short
+            Dim Value As Integer = Short.MinValue
+            For Index As Integer = 0 To UShort.MaxValue
+                For Y As Integer = 0 To 255
+                    Table(Index, Y) = Generator.Invoke(Value, Y)
                 Next
-                B += 1
+                Value += 1
             Next
-            Return A1
+            Return Table
         End Function
         ''' <summary>
         ''' Scales X by Y/255. Y = 255 keeps X, and Y = 51 gives about a fifth of it.
@@ -50,59 +50,59 @@ Namespace Filters
         ''' 0.0667 of full scale, about 2184.
         ''' </summary>
         Private Function SoftClippingGen(ByVal Value As Short) As Short
-            Dim A2 As Single = ToSingle(Value) * 100
-            Dim B As Single = 0.1
-            If A2 < -1.0 Then Return ToShort(-0.6666667F * B)
-            If A2 > 1.0 Then Return ToShort(0.6666667F * B)
-            Return ToShort((A2 - A2 * A2 * A2 / 3) * B)
+            Dim Scaled As Single = ToSingle(Value) * 100
+            Dim Level As Single = 0.1
+            If Scaled < -1.0 Then Return ToShort(-0.6666667F * Level)
+            If Scaled > 1.0 Then Return ToShort(0.6666667F * Level)
+            Return ToShort((Scaled - Scaled * Scaled * Scaled / 3) * Level)
         End Function
         ''' <summary>
         ''' Period 0..1 covers table indices 0..32767, which is exactly one cycle.
         ''' </summary>
         Private Function SinGen(ByVal X As Short) As Short
-            Dim A As Single = ToSingle(X) + 1
-            Return Math.Sin(A * Math.PI * 2) * Short.MaxValue
+            Dim Phase As Single = ToSingle(X) + 1
+            Return Math.Sin(Phase * Math.PI * 2) * Short.MaxValue
         End Function
         Private Function TriangleGen(ByVal X As Short) As Short
-            Dim A As Single = ((ToSingle(X) + 1) * 2) Mod 2
-            Dim B As Single
-            If A < 0.5 Then
-                B = A * 2
-            ElseIf A < 1 Then
-                B = 1 - ((A - 0.5) * 2)
-            ElseIf A < 1.5 Then
-                B = -(A - 1) * 2
-            ElseIf A < 2 Then
-                B = (-(1 - ((A - 1.5) * 2)))
+            Dim Phase As Single = ((ToSingle(X) + 1) * 2) Mod 2
+            Dim Wave As Single
+            If Phase < 0.5 Then
+                Wave = Phase * 2
+            ElseIf Phase < 1 Then
+                Wave = 1 - ((Phase - 0.5) * 2)
+            ElseIf Phase < 1.5 Then
+                Wave = -(Phase - 1) * 2
+            ElseIf Phase < 2 Then
+                Wave = (-(1 - ((Phase - 1.5) * 2)))
             End If
-            Return ToShort(B)
+            Return ToShort(Wave)
         End Function
         Private Function SawthoothGen(ByVal X As Short) As Short
-            Dim A As Single = (ToSingle(X) + 1) Mod 1
-            Dim B As Single = (A - 0.5) * 2
-            Return ToShort(B)
+            Dim Phase As Single = (ToSingle(X) + 1) Mod 1
+            Dim Wave As Single = (Phase - 0.5) * 2
+            Return ToShort(Wave)
         End Function
         ''' <summary>
         ''' Radius is fixed at 0.9 and X is used directly as the frequency.
         ''' </summary>
         Private Function WahAlpha1Gen(ByVal X As Short) As Short
-            Dim A1 As Single = 0.9
-            Dim A2 As Single = X
-            Dim B As Single = 0
-            Dim C As Single = 0
-            StreamPlayer.Filters.DSP.Subtractive.TwoPole.GetAlpha1And2(A1, A2, B, C)
-            Return ToShort(B * 0.5)
+            Dim Radius As Single = 0.9
+            Dim Frequency As Single = X
+            Dim Alpha1 As Single = 0
+            Dim Alpha2 As Single = 0
+            StreamPlayer.Filters.DSP.Subtractive.TwoPole.GetAlpha1And2(Radius, Frequency, Alpha1, Alpha2)
+            Return ToShort(Alpha1 * 0.5)
         End Function
         ''' <summary>
-        ''' The ByRef arguments are swapped so that B receives Alpha2, which is 0.81.
+        ''' Alpha2 is the radius squared, 0.81, whatever X is.
         ''' </summary>
         Private Function WahAlpha2Gen(ByVal X As Short) As Short
-            Dim A As Single = 0.9
-            Dim A1 As Single = X
-            Dim B As Single = 0
-            Dim C As Single = 0
-            StreamPlayer.Filters.DSP.Subtractive.TwoPole.GetAlpha1And2(A, A1, C, B)
-            Return ToShort(B * 0.5)
+            Dim Radius As Single = 0.9
+            Dim Frequency As Single = X
+            Dim Alpha2 As Single = 0
+            Dim Alpha1 As Single = 0
+            StreamPlayer.Filters.DSP.Subtractive.TwoPole.GetAlpha1And2(Radius, Frequency, Alpha1, Alpha2)
+            Return ToShort(Alpha2 * 0.5)
         End Function
 
         ''' <summary>
@@ -136,8 +136,8 @@ Namespace Filters
         ''' wait for it. The other tables are built before the constructor returns.
         ''' </summary>
         Sub New()
-            Dim A As Func1 = AddressOf InitMul
-            MulComplete = A.BeginInvoke(0, Nothing, Nothing)
+            Dim Builder As Func1 = AddressOf InitMul
+            MulComplete = Builder.BeginInvoke(0, Nothing, Nothing)
             Init()
         End Sub
         ''' <summary>

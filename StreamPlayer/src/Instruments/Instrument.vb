@@ -40,11 +40,11 @@ Namespace Instruments
 		''' </summary>
 		Public Function GetNote(ByVal NoteIndex As Integer, ByVal Force As Single, ByVal AproxDuration As Single) As MonoPlayer
 			Dim NewNote As MonoPlayer
-			Dim RDuration As RenderedNote
+			Dim Rendered As RenderedNote
 			
-			RDuration = RenderPool.GetNote(NoteIndex, AproxDuration)
-			If Not IsNothing(RDuration) Then
-				NewNote = New RenderMonoPlayer(PitchOffset, RDuration, Volume)
+			Rendered = RenderPool.GetNote(NoteIndex, AproxDuration)
+			If Not IsNothing(Rendered) Then
+				NewNote = New RenderMonoPlayer(PitchOffset, Rendered, Volume)
 			Else
 				NewNote = InternGetNote(NoteIndex, Force)
 			End If
@@ -148,10 +148,10 @@ Namespace Instruments
 		End Sub
 		
 		Private Sub BeepFilter(ByVal Buffer As StereoBuffer, ByVal Samples As Integer)
-			Dim NoteIndex As Integer, Value As Double
+			Dim I As Integer, Value As Double
 			If IsPressed Then
 				Buffer.Filter(Samples)
-				For NoteIndex = 0 To Samples - 1
+				For I = 0 To Samples - 1
 					Value = Beep.Process(0) * 0.2
 					Buffer.WriteAdd(Value, Value)
 				Next

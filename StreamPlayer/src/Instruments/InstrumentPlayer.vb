@@ -139,8 +139,8 @@ Namespace Instruments
             ' DataLen 1024 with MaxReadLen 1500 grows it by 548.
             If IsNothing(ActualRenderable.RenderStream) Then ActualRenderable.RenderStream = New Data.BufferStream(100)
             If ActualRenderable.RenderStream.MaxReadLen < DataLen * 2 Then
-                Dim LittLen As Integer = DataLen * 2 - ActualRenderable.RenderStream.MaxReadLen
-                ActualRenderable.RenderStream.Grow(LittLen)
+                Dim Shortfall As Integer = DataLen * 2 - ActualRenderable.RenderStream.MaxReadLen
+                ActualRenderable.RenderStream.Grow(Shortfall)
             End If
 
             Dim ReadLen As Integer = (DataLen) * 2

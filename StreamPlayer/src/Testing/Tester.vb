@@ -315,19 +315,19 @@ Namespace Testing
 				ByVal Format As WaveFormat, ByVal Latency As Integer, ByVal Device As Device, _
 				ByVal LocateInHardware As Boolean, ByVal ControlVolume As Boolean, ByVal ControlPan As Boolean, ByVal ControlEffets As Boolean)
             RaiseEvent Out("Create buffer LocateInHardware: " & CStr(LocateInHardware) & " ControlVolume: " & CStr(ControlVolume) & " Pan: " & CStr(ControlPan) & " ControlEffects: " & CStr(ControlEffets))
-			Dim B1 As New BufferDescription(Format)
+			Dim Description As New BufferDescription(Format)
             ' Latency / 1000 is Double division, so 400 ms gives 176400 * 0.4 = 70560 bytes rather
             ' than truncating to zero.
-            B1.BufferBytes = CInt(Format.AverageBytesPerSecond * (Latency / 1000))
-			B1.ControlPan = ControlPan
-			B1.GlobalFocus = False
-			B1.LocateInHardware = LocateInHardware
+            Description.BufferBytes = CInt(Format.AverageBytesPerSecond * (Latency / 1000))
+			Description.ControlPan = ControlPan
+			Description.GlobalFocus = False
+			Description.LocateInHardware = LocateInHardware
 			' Exactly one of hardware or software location is always requested, never both.
-			B1.LocateInSoftware = Not LocateInHardware
-			B1.ControlEffects = ControlEffets
-			B1.ControlVolume = ControlVolume
+			Description.LocateInSoftware = Not LocateInHardware
+			Description.ControlEffects = ControlEffets
+			Description.ControlVolume = ControlVolume
 			' The buffer is only created, never played; construction succeeding is the check.
-			Dim Buffer As New SecondaryBuffer(B1, Device)
+			Dim Buffer As New SecondaryBuffer(Description, Device)
 			Buffer.Dispose()
 		End Sub
 	End Class

@@ -27,10 +27,10 @@ Namespace Filters.DSP
 
         Private Function Triangle(ByVal I As Single) As Object
             I = I Mod 2
-            Dim v As Single = 1
+            Dim Sign As Single = 1
             If I > 1 Then
                 I -= 1
-                v = -1
+                Sign = -1
             End If
             Dim Value As Single
             If I < 0.5 Then
@@ -38,7 +38,7 @@ Namespace Filters.DSP
             Else
                 Value = 1 - (I - 0.5) / 0.5
             End If
-            Return Value * v
+            Return Value * Sign
 
         End Function
 
@@ -49,12 +49,12 @@ Namespace Filters.DSP
                 ' Entry i holds the wave at phase i / 10000 of a cycle, scaled to plus or minus
                 ' 32767.
                 For i = 0 To SineTable.Capacity - 1
-                    Dim dI As Double = Math.Sin(i / SineTable.Capacity * Math.PI * 2)
-                    SineTable.Write(dI * Short.MaxValue)
+                    Dim Wave As Double = Math.Sin(i / SineTable.Capacity * Math.PI * 2)
+                    SineTable.Write(Wave * Short.MaxValue)
 
                     ' Scaling by 2 stretches Triangle's 0..2 period across the whole table.
-                    dI = Triangle(i / SineTable.Capacity * 2)
-                    TriangleTable.Write(dI * Short.MaxValue)
+                    Wave = Triangle(i / SineTable.Capacity * 2)
+                    TriangleTable.Write(Wave * Short.MaxValue)
                 Next
             End If
             Amplitude = 0.5

@@ -20,7 +20,7 @@ Namespace Filters.DSP
         Public Overrides Sub Process()
             ' Tr output, scaled to at most ±0.05, is passed as the bend amount and the bent
             ' frequency is rounded.
-            Dim Tt As Single = Math.Round(StreamPlayer.Music.MusicHelper.CalcBendFreq(Freq, Tr.Process(4) / Short.MaxValue * 0.05F))
+            Dim BentFreq As Single = Math.Round(StreamPlayer.Music.MusicHelper.CalcBendFreq(Freq, Tr.Process(4) / Short.MaxValue * 0.05F))
             A1.Type = DSP.FM.OscillatorType.Sine
             A2.Type = DSP.FM.OscillatorType.Sine
             A3.Type = DSP.FM.OscillatorType.Sine
@@ -31,13 +31,13 @@ Namespace Filters.DSP
             ' The mix weights sum to 0.35, so six full-scale oscillators peak near 11468 and
             ' Outputs stays inside the Short range.
             Outputs = 0
-            Outputs += A1.Process(Tt) * 0.5F * 0.25F
-            Outputs += A3.Process(Tt) * 0.5F * 0.25F
-            Outputs += A2.Process(Tt) * 0.1F * 0.25F
-            Outputs += A4.Process(Tt) * 0.1F * 0.25F
+            Outputs += A1.Process(BentFreq) * 0.5F * 0.25F
+            Outputs += A3.Process(BentFreq) * 0.5F * 0.25F
+            Outputs += A2.Process(BentFreq) * 0.1F * 0.25F
+            Outputs += A4.Process(BentFreq) * 0.1F * 0.25F
 
-            Outputs += B1.Process(Tt) * 0.1F * 0.25F
-            Outputs += B2.Process(Tt) * 0.1F * 0.25F
+            Outputs += B1.Process(BentFreq) * 0.1F * 0.25F
+            Outputs += B2.Process(BentFreq) * 0.1F * 0.25F
             ' The envelope shapes the summed voice, and a further 0.3 sets the final level.
             Outputs = Env.Process(Outputs) * 0.3F
         End Sub

@@ -15,17 +15,17 @@ Namespace Filters.DSP
 
     Public Class Harmonics
         Inherits DSPFilter
-        Public b As New List(Of HarmonicDef)
+        Public HarmonicDefs As New List(Of HarmonicDef)
         Private Freq As Single
         Private Samples As Int32
         Public Sub New()
             ' Starts with the fundamental (ratio 1, amplitude 1) tuned to 440 Hz at 44100.
-            b.Add(New HarmonicDef(1, 1))
+            HarmonicDefs.Add(New HarmonicDef(1, 1))
             SetFrequency(440, 44100)
         End Sub
 
         Public Sub AddHarmonic(ByVal Freq As Single, ByVal Amplitude As Single)
-            b.Add(New HarmonicDef(Freq, Amplitude))
+            HarmonicDefs.Add(New HarmonicDef(Freq, Amplitude))
             ' Retunes every partial so the new one follows the current base frequency.
             SetFrequency(Me.Freq, Samples)
         End Sub
@@ -33,7 +33,7 @@ Namespace Filters.DSP
         Public Sub SetFrequency(ByVal Freq As Single, ByVal Samples As Int32)
             Me.Freq = Freq
             Me.Samples = Samples
-            For Each def In b
+            For Each def In HarmonicDefs
                 def.Beep.SetFrequency(Freq * def.Freq, Samples)
             Next
         End Sub
@@ -43,7 +43,7 @@ Namespace Filters.DSP
 
             Dim v As Int32
             Dim Volume As Single
-            For Each def In b
+            For Each def In HarmonicDefs
                 ' Raising the envelope to the ratio makes higher partials fade faster: at 0.5,
                 ' ratio 1 gives 0.5 and ratio 3 gives 0.125.
                 v += (def.Beep.Process(0) * def.Amplitude) * (EnvelopeVolume ^ def.Freq)

@@ -42,32 +42,32 @@ Public Class Piano
         f1.Beta = 0.8
         f2.Beta = 0.4
         f3.Beta = 0.25
-        Dim a1 As Integer = 0
+        Dim Spike1 As Integer = 0
         ' Three spikes sit at 0, Length/5 and Length/3, rounded to whole samples (Length 100 gives
         ' 0, 20 and 33). Short lines can make them coincide: Length 4 gives 0, 1 and 1.
-        Dim a2 As Integer = DelayLine1.Length / 5
-        Dim a3 As Integer = DelayLine1.Length / 3
-        Dim q1 As Single = 1
-        Dim q2 As Single = 1
-        Dim q3 As Single = 1
-        Dim kk As Single = 1
+        Dim Spike2 As Integer = DelayLine1.Length / 5
+        Dim Spike3 As Integer = DelayLine1.Length / 3
+        Dim Gain1 As Single = 1
+        Dim Gain2 As Single = 1
+        Dim Gain3 As Single = 1
+        Dim Gain As Single = 1
         ' The shaped excitation fills exactly one delay-line length of Brust.
         For j = 0 To DelayLine1.Length - 1
 
             ' The Double 9830.1 is rounded to 9830 when stored as a Short.
-            Dim l As Short = If(j = a1, 9830.1, 0)
-            Dim l2 As Short = If(j = a2, 9830.1, 0)
-            Dim l3 As Short = If(j = a3, 9830.1, 0)
+            Dim Impulse1 As Short = If(j = Spike1, 9830.1, 0)
+            Dim Impulse2 As Short = If(j = Spike2, 9830.1, 0)
+            Dim Impulse3 As Short = If(j = Spike3, 9830.1, 0)
 
-            Dim n3 = f1.Process(l) * q1 + f2.Process(l2) * q2 + f3.Process(l3) * q3
+            Dim Shaped = f1.Process(Impulse1) * Gain1 + f2.Process(Impulse2) * Gain2 + f3.Process(Impulse3) * Gain3
 
             ' The three filter outputs can add up past one filter's range, so the sum goes through
             ' Filter.Clamp before it is stored.
-            Dim nn = Filter.Clamp(CInt(n3 * kk))
-            Me.Brust.Write(nn)
+            Dim Sample = Filter.Clamp(CInt(Shaped * Gain))
+            Me.Brust.Write(Sample)
 
             ' The same impulse goes to both channels.
-            LastImpulse.Write(nn, nn)
+            LastImpulse.Write(Sample, Sample)
         Next
 
     End Sub

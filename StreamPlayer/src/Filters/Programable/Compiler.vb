@@ -182,12 +182,12 @@ Namespace Filters.Programable
                     Dim FilterName As String = Words(1)
                     Dim Dec As String = ""
                     For I As Integer = 3 To Words.Count - 1
-                        Dim num1 As String
-                        num1 = Words(I)
+                        Dim Word As String
+                        Word = Words(I)
 
-                        If num1 <> "(" And _
-                                num1 <> ")" And _
-                                num1 <> "," Then
+                        If Word <> "(" And _
+                                Word <> ")" And _
+                                Word <> "," Then
                             Dec += Words(I) & " "
                         End If
                     Next

@@ -53,8 +53,8 @@ Namespace Instruments.Applied
             Protected Overrides Sub InternFilter(ByVal Buffer As StereoBuffer, ByVal Samples As Integer)
 
                 Buffer.Filter(Samples)
-                Dim NoteIndex As Integer, Value As Single
-                For NoteIndex = 0 To Samples - 1
+                Dim I As Integer, Value As Single
+                For I = 0 To Samples - 1
                     Value = FM.Process(0) * Volume
                     ' Recorded as Int16, while the buffer receives the Single value.
                     RenderValue(Value)

@@ -213,16 +213,16 @@ Namespace Instruments.Applied
                 Dim Rnd As New Random(Seed)
 
                 Dim I As Integer, Vol As Single
-                Dim Short1 As Short
+                Dim NoiseValue As Short
 
                 For I = 0 To Player.DelayLine.Length - 1
                     ' Sum of a positive and a negative uniform part, so values span roughly
                     ' Short.MinValue to Short.MaxValue.
-                    Short1 = Rnd.NextDouble * Short.MaxValue + Rnd.NextDouble * Short.MinValue
+                    NoiseValue = Rnd.NextDouble * Short.MaxValue + Rnd.NextDouble * Short.MinValue
                     ' Position along the burst as a 0 to 1 fraction: the level rises over the
                     ' first 10 % and falls linearly to 0 at the end.
                     Vol = CalcBrustVolume(0.1, 0, I / Player.DelayLine.Length)
-                    Brust.Write(Filters.Filter.Clamp(PickLP.Process(Short1) * Vol * (PickVol * 0.5!) * Force))
+                    Brust.Write(Filters.Filter.Clamp(PickLP.Process(NoiseValue) * Vol * (PickVol * 0.5!) * Force))
                 Next
 
 
@@ -248,11 +248,11 @@ Namespace Instruments.Applied
 
             Protected Overloads Overrides Sub InternFilter(ByVal Buffer As StereoBuffer, ByVal Samples As Integer)
                 Buffer.Filter(Samples)
-                Dim NoteIndex As Integer
-                Dim Short1 As Short
-                For NoteIndex = 0 To Samples - 1
-                    Short1 = Process()
-                    Buffer.WriteAdd(Short1, Short1)
+                Dim I As Integer
+                Dim Sample As Short
+                For I = 0 To Samples - 1
+                    Sample = Process()
+                    Buffer.WriteAdd(Sample, Sample)
                 Next
 
 
@@ -304,10 +304,10 @@ Namespace Instruments.Applied
             End Sub
             Protected Overrides Sub InternFilter(ByVal Buffer As StereoBuffer, ByVal Samples As Integer)
                 Buffer.Filter(Samples)
-                Dim NoteIndex As Integer
+                Dim I As Integer
                 Dim Sample1, Sample2, Sample3 As Short
 
-                For NoteIndex = 0 To Samples - 1
+                For I = 0 To Samples - 1
                     If TimeToPluck > 0 Then
                         TimeToPluck -= 1
                         If TimeToPluck = 0 Then G2.NoteOn()
@@ -359,15 +359,15 @@ Namespace Instruments.Applied
         Public Sub New(ByVal Seed As Integer, ByVal Freq As Single)
             Dim Rnd As New Random(Seed)
 
-            Dim StrPerCic As Single
+            Dim SamplesPerCycle As Single
             Dim I As Integer
 
             ' Samples per cycle at 44100 Hz: about 537.8 for 82 Hz and 100.2 for 440 Hz.
-            StrPerCic = 44100 / Freq
+            SamplesPerCycle = 44100 / Freq
 
-            ReDim Data(StrPerCic - 1)
+            ReDim Data(SamplesPerCycle - 1)
 
-            For I = 0 To StrPerCic - 1
+            For I = 0 To SamplesPerCycle - 1
                 Data(I) = Rnd.NextDouble * Short.MaxValue + Rnd.NextDouble * Short.MinValue
             Next
 

@@ -56,8 +56,8 @@ Namespace Instruments.Applied
 		
 		Protected Overrides Sub InternFilter(ByVal Buffer As StereoBuffer, ByVal Samples As Integer)
 			Buffer.Filter(Samples)
-			Dim NoteIndex As Integer, Value As Int16
-			For NoteIndex = 0 To Samples - 1
+			Dim I As Integer, Value As Int16
+			For I = 0 To Samples - 1
 				Value = Filter.Process(0)
 				RenderValue(Value)
 				Buffer.WriteAdd(Value, Value)

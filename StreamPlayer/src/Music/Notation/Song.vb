@@ -36,10 +36,10 @@ Public Class Song
         ' Example: StaffDuration 4, TrackDuration 10, Position 0, old position 9. Floor(9/4) = 2
         ' and the limit is Ceiling(2.5) - 1 = 2, so the tracks move to Pos + 8.
         Dim oldPos As Double = Tracks(0).PlayingPosition
-        Dim Beat As Integer = Math.Floor((oldPos - Staff.Position) / Staff.StaffDuration)
-        Beat = Math.Max(Math.Min(Beat, Math.Ceiling(Staff.TrackDuration / Staff.StaffDuration) - 1), 0)
+        Dim Repetition As Integer = Math.Floor((oldPos - Staff.Position) / Staff.StaffDuration)
+        Repetition = Math.Max(Math.Min(Repetition, Math.Ceiling(Staff.TrackDuration / Staff.StaffDuration) - 1), 0)
         For i As Integer = 0 To Tracks.Count - 1
-          Tracks(i).PlayingPosition = Pos + Beat * Staff.StaffDuration
+          Tracks(i).PlayingPosition = Pos + Repetition * Staff.StaffDuration
         Next
       End If
     End If

@@ -73,10 +73,10 @@ Namespace Music.Notation
                 ' The position is widened by this much on each side. For example, with a staff at
                 ' [4, 8) and position 3.5, the value 4.5 reaches the staff, so the track is not
                 ' sleeping.
-                Dim tt As Single = 1
+                Dim Margin As Single = 1
 
-                Dim ActualTime As Double = _PlayingPosition + tt
-                Dim LastTime As Double = _PlayingPosition - tt
+                Dim ActualTime As Double = _PlayingPosition + Margin
+                Dim LastTime As Double = _PlayingPosition - Margin
                 If Not IsNothing(LastActualStaff) AndAlso ActualTime >= LastActualStaff.Position AndAlso LastTime < LastActualStaff.Position + LastActualStaff.TrackDuration Then Return False
 
                 For i As Integer = 0 To Staffs.Count - 1

@@ -77,13 +77,13 @@ Namespace Music.Notation
 
                         For Each Note As Note In Beat.Notes
                             Dim NoteIndex As Integer = KeySignature.GetNoteIndex(Note.Pitch, 0, Note.Accidents)
-                            Dim StringNote As MonoPlayer = Instrument.GetNote(NoteIndex, Note.Force, TempoSpeed)
+                            Dim NotePlayer As MonoPlayer = Instrument.GetNote(NoteIndex, Note.Force, TempoSpeed)
 
-                            If StringNote.SupportRendering Then
+                            If NotePlayer.SupportRendering Then
                                 StereoBuffer.Clear()
                                 StereoBuffer.Fill(0, StereoBuffer.Capacity - 1)
 
-                                RenderNote(StereoBuffer, StringNote, TempoSpeed)
+                                RenderNote(StereoBuffer, NotePlayer, TempoSpeed)
                             End If
                         Next
                     Next

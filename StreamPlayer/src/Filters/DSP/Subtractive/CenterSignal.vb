@@ -4,9 +4,9 @@ Namespace Filters.DSP.Subtractive
         Dim AverageSignalCenter As Short
         Dim SlowSignalCenter As Single
         Sub New()
-            Dim A As Double = 0.01
-            Am = FMath.ToByte(A)
-            InvAm = FMath.ToByte(1 - A)
+            Dim Amount As Double = 0.01
+            Am = FMath.ToByte(Amount)
+            InvAm = FMath.ToByte(1 - Amount)
         End Sub
         Dim Am, InvAm As Byte
         ''' <summary>

@@ -6,18 +6,18 @@ Namespace Filters.DSP.Subtractive
         ''' Subtracts the sample at delay 2 from the current one, so DC cancels.
         ''' </summary>
         Public Overrides Sub Process()
-            Dim S As Short
-            Dim [IS] As Short = Inputs
+            Dim Delayed As Short
+            Dim Input As Short = Inputs
 
-            Buffer.Write([IS])
+            Buffer.Write(Input)
             Buffer.Read()
 
-            S += Buffer.ReadDelay(2)
+            Delayed += Buffer.ReadDelay(2)
             ' Limiting to -32767 before negating avoids the -32768 case, which has no positive
             ' Short.
-            S = -Math.Max(S, -Short.MaxValue)
+            Delayed = -Math.Max(Delayed, -Short.MaxValue)
 
-            Outputs = FMath.Add([IS], S)
+            Outputs = FMath.Add(Input, Delayed)
         End Sub
     End Class
 End Namespace

@@ -19,15 +19,15 @@ Namespace Filters.DSP.Subtractive
         ''' must stay below the buffer size of 5000.
         ''' </summary>
         Public Overrides Sub Process()
-            Dim S As Integer
-            Dim [IS] As Short = Inputs
+            Dim Sum As Integer
+            Dim Input As Short = Inputs
 
-            Buffer.Write([IS])
+            Buffer.Write(Input)
             Buffer.Read()
             For C As Integer = 1 To _Samples
-                S += Buffer.ReadDelay(C)
+                Sum += Buffer.ReadDelay(C)
             Next
-            Outputs = S \ _Samples
+            Outputs = Sum \ _Samples
         End Sub
     End Class
 End Namespace

@@ -25,20 +25,20 @@ Namespace Filters.DSP.Subtractive
             End Set
         End Property
         Public Overrides Sub Process()
-            Dim S As Integer
-            Dim [IS] As Short = Inputs
+            Dim Sum As Integer
+            Dim Input As Short = Inputs
 
-            Buffer.Write([IS])
+            Buffer.Write(Input)
             Buffer.Read()
             For C As Integer = 1 To IntSamples
-                S += Buffer.ReadDelay(C)
+                Sum += Buffer.ReadDelay(C)
             Next
             If FracSamples > 0 Then
-                S += Buffer.ReadDelay(IntSamples + 1) * FracSamples
+                Sum += Buffer.ReadDelay(IntSamples + 1) * FracSamples
             End If
-            ' S is an Integer, so the scaled average is rounded back to a whole number.
-            S *= InvSampleSum
-            Outputs = S
+            ' Sum is an Integer, so the scaled average is rounded back to a whole number.
+            Sum *= InvSampleSum
+            Outputs = Sum
 
         End Sub
     End Class

@@ -17,16 +17,16 @@ Namespace Filters.DSP.Subtractive
         ''' </summary>
         Sub SetRadFreq(ByVal Radius As Single, ByVal Frequency As Single)
             Const SampleTime As Single = 0.000022675737
-            Dim A As Single = SampleTime * 2 * Math.PI * Frequency
+            Dim Angle As Single = SampleTime * 2 * Math.PI * Frequency
             ' Radius 0.9 at 0 Hz gives Alpha1 = -1.8 and Alpha2 = 0.81. Radius must be below 1 for
             ' the output to decay.
-            Alpha1 = -2 * Radius * Math.Cos(A)
+            Alpha1 = -2 * Radius * Math.Cos(Angle)
             Alpha2 = Radius * Radius
         End Sub
         Shared Sub GetAlpha1And2(ByVal Radius As Single, ByVal Frequency As Single, ByRef Alpha1 As Single, ByRef Alpha2 As Single)
             Const SampleTime As Single = 0.000022675737
-            Dim A As Single = SampleTime * 2 * Math.PI * Frequency
-            Alpha1 = -2 * Radius * Math.Cos(A)
+            Dim Angle As Single = SampleTime * 2 * Math.PI * Frequency
+            Alpha1 = -2 * Radius * Math.Cos(Angle)
             Alpha2 = Radius * Radius
         End Sub
         ''' <summary>
