@@ -29,8 +29,7 @@ Public Class TrackMan
     ''' </summary>
     Private Sub CloseForm()
         If InvokeRequired Then
-            Dim CloseForm As New Action(AddressOf Me.CloseForm)
-            Invoke(CloseForm)
+            Invoke(New Action(AddressOf CloseForm))
         Else
             ForceClosing = True
             Close()
@@ -43,8 +42,7 @@ Public Class TrackMan
     ''' </summary>
     Private Sub SafePlayerHasStopped()
         If InvokeRequired Then
-            Dim PlayerStop As New Action(AddressOf SafePlayerHasStopped)
-            Invoke(PlayerStop)
+            Invoke(New Action(AddressOf SafePlayerHasStopped))
         Else
             PlayerHasStopped()
         End If
@@ -157,21 +155,21 @@ Public Class TrackMan
     End Sub
     Private Sub SaveFile(ByVal File As String)
         ' FileMode.Create truncates an existing file before writing.
-        Dim SaveForm As New IO.FileStream(File, IO.FileMode.Create)
+        Dim SaveStream As New IO.FileStream(File, IO.FileMode.Create)
         Try
             Dim Settings As New Xml.XmlWriterSettings
             Settings.Indent = True
             Settings.IndentChars = " "
             Settings.NewLineChars = ControlChars.NewLine
             Settings.OmitXmlDeclaration = True
-            Dim aXmlWriter As Xml.XmlWriter = Xml.XmlWriter.Create(SaveForm, Settings)
+            Dim aXmlWriter As Xml.XmlWriter = Xml.XmlWriter.Create(SaveStream, Settings)
             TrackManagerControl1.Tracks.Save(aXmlWriter)
             ' The writer is flushed and closed before the stream, so buffered XML reaches the file.
             aXmlWriter.Flush()
             aXmlWriter.Close()
         Finally
             ' The file is released even when writing fails.
-            SaveForm.Close()
+            SaveStream.Close()
         End Try
     End Sub
     Private Sub OpenAction()
@@ -187,19 +185,19 @@ Public Class TrackMan
     ''' the file is closed and the player restarted either way.
     ''' </summary>
     Private Sub PostOpenAction()
-        Dim OpenForm As IO.FileStream = Nothing
+        Dim OpenStream As IO.FileStream = Nothing
         Try
-            OpenForm = New IO.FileStream(OpenFileDialog1.FileName, IO.FileMode.Open)
+            OpenStream = New IO.FileStream(OpenFileDialog1.FileName, IO.FileMode.Open)
             LastFile = OpenFileDialog1.FileName
             Dim Settings As New Xml.XmlReaderSettings
             Settings.IgnoreWhitespace = True
             Settings.IgnoreComments = True
-            Dim aXmlReader As Xml.XmlReader = Xml.XmlReader.Create(OpenForm, Settings)
+            Dim aXmlReader As Xml.XmlReader = Xml.XmlReader.Create(OpenStream, Settings)
             TrackManagerControl1.LoadSong(aXmlReader)
         Catch Ex As Exception
             MessageBox.Show(Ex.Message, Text)
         Finally
-            If Not IsNothing(OpenForm) Then OpenForm.Close()
+            If Not IsNothing(OpenStream) Then OpenStream.Close()
         End Try
         StaffControl1.Staff = Nothing
         TrackManagerControl1.UpdateAll()

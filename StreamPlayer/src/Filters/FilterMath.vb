@@ -29,10 +29,10 @@ Namespace Filters
         ''' argument 0..255.
         ''' </summary>
         Shared Function GenerateTable(ByVal Generator As Func2) As Short(,)
-            Dim Table(UShort.MaxValue, 255) As Short
+            Dim Table(UShort.MaxValue, Byte.MaxValue) As Short
             Dim Value As Integer = Short.MinValue
             For Index As Integer = 0 To UShort.MaxValue
-                For Y As Integer = 0 To 255
+                For Y As Integer = 0 To Byte.MaxValue
                     Table(Index, Y) = Generator.Invoke(Value, Y)
                 Next
                 Value += 1

@@ -13,7 +13,7 @@ Namespace Filters.Programable
         Public FilterDec As New List(Of String)
 
         Sub New()
-            For I As Integer = 0 To 6
+            For I As Integer = 0 To Instruction.Copy
                 Dim NewIns As Instruction = CType(I, Instruction)
                 InsDic.Add(NewIns.ToString.ToUpper, NewIns)
             Next
