@@ -80,19 +80,19 @@ Namespace Testing
             RaiseEvent Out("Stream test...")
 			Try
 				Dim Reader As New WavFileReader(My.Resources.Cymbal1)
-				Dim R As WaveFileBufferRead = Reader.GetReader
-				Dim In1 As Boolean = True
-				Dim End1 As Short
-				Dim End2 As Short
+				Dim FrameReader As WaveFileBufferRead = Reader.GetReader
+				Dim Reading As Boolean = True
+				Dim L As Short
+				Dim R As Short
                 Dim Pos As Integer
 				' Allows Data.Count * 2 + 1 reads; if Read still returns True after all of them,
 				' the warning below fires.
 				For Pos = 0 To Reader.Data.Count * 2
-					' Stops as soon as a Read has returned False, leaving In1 False.
-					If In1 = False Then Exit For
-					In1 = R.Read(End1, End2)
+					' Stops as soon as a Read has returned False, leaving Reading False.
+					If Reading = False Then Exit For
+					Reading = FrameReader.Read(L, R)
 				Next
-				If In1 Then
+				If Reading Then
 					RaiseEvent Out("Warning: Stream test: WavFileReader doesn't stop reading")
 				End If
 			Catch EX As Exception
