@@ -12,8 +12,8 @@ Namespace Filters
         Dim WahAlpha1LookUp() As Short
         Dim WahAlpha2LookUp() As Short
         ''' <summary>
-        ''' Builds 65536 entries because the array bound is inclusive. Entry C holds Generator(C -
-        ''' 32768).
+        ''' Builds 65536 entries because the array bound is inclusive. Entry Index holds
+        ''' Generator(Index - 32768).
         ''' </summary>
         Shared Function GenerateTable(ByVal Generator As Func1) As Short()
             Dim Table(UShort.MaxValue) As Short
